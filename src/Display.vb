@@ -27,7 +27,7 @@ Public Class Display
     Public Sub Resize(ByVal x As Integer, ByVal y As Integer)
         Width = x : Higth = y
         ' Each redraw builds a new bitmap, so GetImage must be read again after every Draw.
-        part = New Bitmap(x, y, Imaging.PixelFormat.Format24bppRgb)
+        part = New Bitmap(x, y, Imaging.PixelFormat.Format32bppArgb)
         g = Graphics.FromImage(part)
         g.FillRectangle(Brushes.Black, 0, 0, x, y)
 

@@ -732,7 +732,10 @@ Public Class FirebirdToExcel
     Dim h_First As Hashtable
     Dim h_Other As Hashtable
 
-    Private Sub initreservHirebird()
+    ''' <summary>
+    ''' Firebird's reserved words, also read by DbQuoter.
+    ''' </summary>
+    Friend Shared Function ReservedWords() As String()
         Dim ar() As String = { _
              "ACTION", "ACTIVE", "ADD", "ADMIN", "AFTER", _
              "ALL", "ALTER", "AND", "ANY", "AS", _
@@ -791,6 +794,11 @@ Public Class FirebirdToExcel
              "WAIT", "WEEKDAY", "WHEN", "WHENEVER", "WHERE", _
              "WHILE", "WITH", "WORK", "WRITE", "YEAR", _
              "YEARDAY"}
+        Return ar
+    End Function
+
+    Private Sub initreservHirebird()
+        Dim ar() As String = ReservedWords()
 
         ' Case-insensitive, so "order" matches ORDER.
         h_Reserv = New Hashtable(StringComparer.InvariantCultureIgnoreCase)

@@ -31,17 +31,14 @@ Public Class frmHistory
     Private Sub Button1_Click(sender As Object, e As EventArgs)
     End Sub
     ''' <summary>
-    ''' Skips the first SizeChanged, which fires during InitializeComponent before Load has created
-    ''' img; resizing then would act on Nothing.
+    ''' Skips every SizeChanged that fires before Load has created img (during InitializeComponent,
+    ''' and under Mono once more from auto-scaling); resizing then would act on Nothing.
     ''' </summary>
-    Dim b As Boolean = False
     Private Sub PictureBox1_SizeChanged(sender As Object, e As EventArgs) Handles picturebox1.SizeChanged
-        If b Then
+        If img IsNot Nothing Then
             img.Resize(picturebox1.Size.Width, picturebox1.Size.Height)
 
             picturebox1.Image = img.GetImage
-        Else
-            b = True
         End If
     End Sub
 

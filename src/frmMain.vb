@@ -341,15 +341,12 @@ onError:
             dImg.TimeInterval = TrackBar1.Value
         End If
     End Sub
-    Dim f As Boolean = False
     Private Sub PictureBox1_SizeChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles PictureBox1.SizeChanged
-        ' Skips the first SizeChanged, which comes while the designer sets the size and before
-        ' Load has created dImg.
-        If f = True Then
+        ' Skips every SizeChanged before Load has created dImg: the designer's and, under Mono,
+        ' the auto-scaling's.
+        If dImg IsNot Nothing Then
             dImg.Resize(PictureBox1.Size.Width, PictureBox1.Size.Height)
             PictureBox1.Image = dImg.GetImage
-        Else
-            f = True
         End If
     End Sub
 
@@ -486,7 +483,7 @@ onError:
 #End Region
 
     Private Sub ToolStripLabel1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ToolStripLabel1.Click
-        Form2.Show()
+        frmHistory.Show()
     End Sub
 
     ''' <summary>

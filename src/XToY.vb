@@ -1,0 +1,6 @@
+''' <summary>
+''' Base class of the exporters that read a Firebird database into another form (FirebirdToFirebird,
+''' FirebirdToExcel).
+''' </summary>
+Public MustInherit Class XToY
+End Class
