@@ -91,7 +91,7 @@ Public Class frmMain
     ''' <summary>
     ''' Connect is enabled only when both combos have text or the port is open.
     ''' </summary>
-    Sub UpdateToolStrip()
+    Sub UpdateToolStrip() Handles tscbCOMList.TextChanged, tscbBaud.TextChanged
         If tscbCOMList.Text <> "" And tscbBaud.Text <> "" And com.IsOpen = False Then
             tsbtnConnection.Enabled = True
             SplitContainer1.Panel1.Enabled = False
