@@ -13,4 +13,4 @@ board=$!
 trap 'kill $board' EXIT
 for i in $(seq 50); do grep -q "slave 1" "$dir/board.log" 2>/dev/null && break; sleep 0.1; done
 BOARD_PORT="$dir/port" BOARD_LOG="$dir/board.log" xvfb-run -a -s "-screen 0 1280x1024x24" \
-    env LD_PRELOAD="$PWD/stubs/ptyshim/ptyshim.so" mono "$out/xunit.console.exe" "$out/Drataza.Tests.dll"
+    env LD_PRELOAD="$PWD/stubs/ptyshim/ptyshim.so" mono "$out/xunit.console.exe" "$out/Drataza.Tests.dll" "$@"

@@ -140,7 +140,7 @@ Public Class FirebirdToExcel
         ' The list is rebuilt from scratch, and every table and column starts selected again.
         h_TAbles = New Generic.SortedList(Of String, DBTable)
         For Each dr As DataRow In tbl.Rows
-            Dim tbid As String = dr(0)
+            Dim tbid As String = CStr(dr(0)).Trim
             Dim tb As New DBTable
             tb.Name = tbid
             tb.DBTarget = "Excel"

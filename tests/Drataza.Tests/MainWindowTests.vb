@@ -82,8 +82,7 @@ Public Class MainWindowTests
                 Assert.True(WaitFor(Function() CInt(f.lblUpdates.Text) > 0))
                 Assert.Equal(f.ProgressBar1.Value, CInt(f.lblAn.Text))
                 ' The light reading's line is drawn in lime.
-                Dim chart As New Bitmap(f.PictureBox1.Image)
-                Assert.Contains(Color.Lime.ToArgb, From x In Enumerable.Range(0, chart.Width) From y In Enumerable.Range(0, chart.Height) Select chart.GetPixel(x, y).ToArgb)
+                Assert.True(Drawn(f.PictureBox1.Image, Color.Lime))
                 f.ToolStripButton3.PerformClick()
                 Pump(300)
                 Dim shown As String = f.lblAn.Text

@@ -27,8 +27,8 @@ Friend Module Support
 
     ''' <summary>
     ''' Runs act while a timer on this thread answers the modal dialogs it opens: a message box is
-    ''' closed and its text kept; any other dialog gets the next answer typed into its first text or
-    ''' combo box, then its accept button pressed. Gives the message boxes' texts.
+    ''' answered with its first button and its text kept; any other dialog gets the next answer typed into its first text or
+    ''' editable combo box, then its accept button pressed. Gives the message boxes' texts.
     ''' </summary>
     Function Answering(ByVal act As Action, ParamArray answers() As String) As List(Of String)
         Dim messages As New List(Of String)
@@ -40,15 +40,16 @@ Friend Module Support
                     For Each f As Form In Application.OpenForms.Cast(Of Form).ToList
                         If Not f.Modal OrElse Not f.Visible OrElse done.Contains(f) Then Continue For
                         done.Add(f)
-                        Dim text As FieldInfo = f.GetType.GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance)
-                        If text IsNot Nothing Then
-                            messages.Add(CStr(text.GetValue(f)))
-                            f.Close()
+                        Dim accept As Button
+                        If f.GetType.Name = "MessageBoxForm" Then
+                            messages.Add(Field(Of String)(f, "msgbox_text"))
+                            accept = Field(Of Button())(f, "buttons")(0)
                         Else
-                            Dim box As Control = Find(f, Function(c) TypeOf c Is TextBox OrElse TypeOf c Is ComboBox)
-                            box.Text = pending.Dequeue
-                            f.AcceptButton.PerformClick()
+                            Find(f, Function(c) TypeOf c Is TextBox OrElse TypeOf c Is ComboBox AndAlso CType(c, ComboBox).DropDownStyle = ComboBoxStyle.DropDown).Text = pending.Dequeue
+                            accept = CType(f.AcceptButton, Button)
                         End If
+                        ' Pressed after this tick, so that a dialog it opens is answered too.
+                        f.BeginInvoke(New Action(AddressOf accept.PerformClick))
                     Next
                 End Sub
             t.Start()
@@ -67,6 +68,14 @@ Friend Module Support
     End Function
 
     ''' <summary>
+    ''' Whether any pixel of image has colour c.
+    ''' </summary>
+    Function Drawn(ByVal image As Image, ByVal c As Color) As Boolean
+        Dim b As New Bitmap(image)
+        Return Enumerable.Range(0, b.Width).Any(Function(x) Enumerable.Range(0, b.Height).Any(Function(y) b.GetPixel(x, y).ToArgb = c.ToArgb))
+    End Function
+
+    ''' <summary>
     ''' A private field of the program's own, as the form holds it.
     ''' </summary>
     Function Field(Of T)(ByVal owner As Object, ByVal name As String) As T
@@ -82,19 +91,40 @@ Friend Module Support
         End Get
     End Property
 
-    Function Connect(Optional ByVal path As String = Nothing) As FbConnection
-        Dim cn As New FbConnection(New FbConnectionStringBuilder With {.DataSource = "localhost", .Database = If(path, DbPath), .UserID = "SYSDBA", .Password = "masterkey"}.ConnectionString)
+    Function Connect(ByVal db As String) As FbConnection
+        Dim cn As New FbConnection(New FbConnectionStringBuilder With {.DataSource = "localhost", .Database = db, .UserID = "SYSDBA", .Password = "masterkey"}.ConnectionString)
         cn.Open()
         Return cn
     End Function
 
     Function Scalar(ByVal sql As String, ParamArray values() As Object) As Object
-        Using cn As FbConnection = Connect(), cmd As New FbCommand(sql, cn)
+        Return ScalarIn(DbPath, sql, values)
+    End Function
+
+    Function ScalarIn(ByVal db As String, ByVal sql As String, ParamArray values() As Object) As Object
+        Using cn As FbConnection = Connect(db), cmd As New FbCommand(sql, cn)
             For i As Integer = 0 To values.Length - 1
                 cmd.Parameters.AddWithValue("@p" & i, values(i))
             Next
             Return cmd.ExecuteScalar
         End Using
+    End Function
+
+    Function TempFile(ByVal extension As String) As String
+        Return Path.Combine(Path.GetTempPath, Path.GetRandomFileName & extension)
+    End Function
+
+    ''' <summary>
+    ''' A new empty database, rebuilt from script with isql as a user would; gives its path.
+    ''' </summary>
+    Function Restore(ByVal script As String) As String
+        Dim db As String = TempFile(".fdb")
+        FbConnection.CreateDatabase(New FbConnectionStringBuilder With {.DataSource = "localhost", .Database = db, .UserID = "SYSDBA", .Password = "masterkey"}.ConnectionString)
+        Using isql As Process = Process.Start(New ProcessStartInfo("isql-fb", String.Format("-q -user SYSDBA -password masterkey -i ""{0}"" ""localhost:{1}""", script, db)) With {.UseShellExecute = False, .RedirectStandardError = True})
+            isql.StandardError.ReadToEnd()
+            isql.WaitForExit()
+        End Using
+        Return db
     End Function
 
     ''' <summary>
