@@ -6,11 +6,12 @@ End Enum
 ''' Writes identifiers for the database named in the constructor.
 ''' </summary>
 Public Class DbQuoter
-    Private ReadOnly _db As dbEnum
     Private Shared ReadOnly Reserved As New HashSet(Of String)(FirebirdToExcel.ReservedWords(), StringComparer.OrdinalIgnoreCase)
 
+    ''' <summary>
+    ''' Firebird is the one database known.
+    ''' </summary>
     Public Sub New(ByVal db As dbEnum)
-        _db = db
     End Sub
 
     ''' <summary>
