@@ -5,7 +5,8 @@ Imports FirebirdSql.Data.FirebirdClient
 <Assembly: CollectionBehavior(DisableTestParallelization:=True)>
 
 ''' <summary>
-''' What the tests share: the message loop, modal dialogs, DataLog.fdb, the board stand-in and pty pairs.
+''' What the tests share: the message loop, modal dialogs, DataLog.fdb, the board stand-in and pty
+''' pairs.
 ''' </summary>
 Friend Module Support
     ''' <summary>
@@ -26,9 +27,9 @@ Friend Module Support
     End Sub
 
     ''' <summary>
-    ''' Runs act while a timer on this thread answers the modal dialogs it opens: a message box is
-    ''' answered with its first button and its text kept; any other dialog gets the next answer typed into its first text or
-    ''' editable combo box, then its accept button pressed. Gives the message boxes' texts.
+    ''' Runs act while a timer on this thread answers the modal dialogs it opens: a message box gets
+    ''' its first button and its text is kept; any other dialog gets the next answer typed into its
+    ''' first text or editable combo box, then its accept button. Gives the message boxes' texts.
     ''' </summary>
     Function Answering(ByVal act As Action, ParamArray answers() As String) As List(Of String)
         Dim messages As New List(Of String)
