@@ -5,7 +5,7 @@ Namespace Modbus_S
     ''' <summary>
     ''' Modbus RTU master on a serial port. Replies are read on a thread of its own, since Mono never
     ''' raises DataReceived; each whole reply frame whose CRC checks out is handed to MessageRecived
-    ''' on that thread. Close does not wait for the thread, which ends once the port is closed.
+    ''' on that thread, which ends once the port is closed.
     ''' </summary>
     Public Class Modbus
         Inherits SerialPort
@@ -56,18 +56,37 @@ Namespace Modbus_S
             Write(frame, 0, frame.Length)
         End Sub
 
+        ''' <summary>
+        ''' Held while a byte is read, so that the port is never closed under a read: Mono's port reads
+        ''' by file number, which a socket opened after the close may already hold.
+        ''' </summary>
+        Private ReadOnly reading As New Object
+
+        ''' <summary>
+        ''' Close and Dispose wait for a read in progress (one ReadTimeout at most), never for the
+        ''' handler of a reply.
+        ''' </summary>
+        Protected Overrides Sub Dispose(ByVal disposing As Boolean)
+            SyncLock reading
+                MyBase.Dispose(disposing)
+            End SyncLock
+        End Sub
+
         Private Sub ReadFrames()
             Dim frame As New List(Of Byte)
-            Do While IsOpen
-                Try
-                    frame.Add(CByte(ReadByte()))
-                Catch ex As TimeoutException
-                    frame.Clear()
-                    Continue Do
-                Catch ex As Exception
-                    ' The port was closed.
-                    Exit Do
-                End Try
+            Do
+                SyncLock reading
+                    If Not IsOpen Then Exit Do
+                    Try
+                        frame.Add(CByte(ReadByte()))
+                    Catch ex As TimeoutException
+                        frame.Clear()
+                        Continue Do
+                    Catch ex As Exception
+                        ' A port that fails ends the reading.
+                        Exit Do
+                    End Try
+                End SyncLock
                 Dim n As Integer = FrameLength(frame)
                 If frame.Count = n Then
                     If Crc16(frame.ToArray, n - 2) = (frame(n - 2) Or (CInt(frame(n - 1)) << 8)) Then

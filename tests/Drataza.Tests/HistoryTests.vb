@@ -24,7 +24,7 @@ Public Class HistoryTests
     <Fact>
     Public Sub OpensOnTheLogWithTheSavedQueriesQueryAndAnEmptyChart()
         Using f As New frmHistory
-            Assert.Empty(Answering(Sub() f.Show()))
+            Open(f)
             Assert.Equal(ConnectionState.Open, Field(Of FbConnection)(f, "cn").State)
             Assert.Equal(SavedQueries, f.TextBox1.Text)
             Assert.False(Drawn(f.picturebox1.Image, Color.Red))
@@ -34,7 +34,7 @@ Public Class HistoryTests
     <Fact>
     Public Sub QueriesPutsTheSavedQueriesQueryBack()
         Using f As New frmHistory
-            f.Show()
+            Open(f)
             f.TextBox1.Text = LightQuery
             f.ToolStripButton1.PerformClick()
             Assert.Equal(SavedQueries, f.TextBox1.Text)
@@ -45,7 +45,7 @@ Public Class HistoryTests
     Public Sub RunFillsTheGridAndChartsItAndBadSqlShowsItsError()
         LogReadings()
         Using f As New frmHistory
-            f.Show()
+            Open(f)
             f.TextBox1.Text = "select tim, val from nowhere"
             Dim messages = Answering(Sub() f.ToolStripButton2.PerformClick())
             Assert.Single(messages)
@@ -61,7 +61,7 @@ Public Class HistoryTests
     Public Sub QuotaQryMakesTheInsertThatSavesTheQuery()
         Dim name As String = "q" & Date.Now.Ticks
         Using f As New frmHistory
-            f.Show()
+            Open(f)
             f.TextBox1.Text = "select 'it''s' from rdb$database"
             f.ToolStripButton3.PerformClick()
             Assert.Equal("insert into queries(name,qrystring)" & vbCrLf & "values('NAME HERE'," & vbCrLf & "'select ''it''''s'' from rdb$database;');", f.TextBox1.Text)
@@ -77,7 +77,7 @@ Public Class HistoryTests
     Public Sub BackUpSavesAScriptThatRebuildsTheDatabase()
         Dim script As String = TempFile(".sql")
         Using f As New frmHistory
-            f.Show()
+            Open(f)
             Answering(Sub() f.ToolStripButton4.PerformClick(), script)
         End Using
         Dim copy As String = Restore(script)
@@ -93,7 +93,7 @@ Public Class HistoryTests
         LogReadings()
         Dim book As String = TempFile(".xlsx"), other As String = TempFile(".xlsx")
         Using f As New frmHistory
-            f.Show()
+            Open(f)
             f.TextBox1.Text = LightQuery
             Assert.Equal({"Name not unique"}, Answering(Sub() f.ToolStripButton5.PerformClick(), book, "DATES", "Light"))
             Answering(Sub() f.ToolStripButton5.PerformClick(), book, "Light again")

@@ -11,7 +11,7 @@ Public Class MainWindowTests
     ''' </summary>
     Private Shared Sub WithBoard(ByVal use As Action(Of frmMain))
         Using f As New frmMain
-            f.Show()
+            Open(f)
             f.tscbCOMList.Text = Port
             f.tsbtnConnection.PerformClick()
             Try
@@ -36,8 +36,7 @@ Public Class MainWindowTests
     <Fact>
     Public Sub StartOpensTheLogAndDrawsTheChart()
         Using f As New frmMain
-            Dim messages = Answering(Sub() f.Show())
-            Assert.Empty(messages)
+            Open(f)
             Assert.Equal(ConnectionState.Open, Field(Of FbConnection)(f, "cn").State)
             Assert.Equal(f.PictureBox1.Size, f.PictureBox1.Image.Size)
             Assert.Equal("COM3", f.tscbCOMList.Text)
@@ -62,7 +61,7 @@ Public Class MainWindowTests
     <Fact>
     Public Sub NoPortNameDisablesConnectAndABadPortShowsItsError()
         Using f As New frmMain
-            f.Show()
+            Open(f)
             f.tscbCOMList.Text = ""
             Assert.False(f.tsbtnConnection.Enabled)
             f.tscbCOMList.Text = "/nonexistent/tty"
@@ -168,7 +167,7 @@ Public Class MainWindowTests
     <Fact>
     Public Sub AnExceptionReplyShowsTheModbusError()
         Using pty As New PtyPair, f As New frmMain
-            f.Show()
+            Open(f)
             f.tscbCOMList.Text = pty.Port
             f.tsbtnConnection.PerformClick()
             ' Illegal data address (2) in answer to a read, with its CRC.
@@ -184,7 +183,7 @@ Public Class MainWindowTests
     <Fact>
     Public Sub HistoryOpensFromItsButtonAndTheBoardConnectionLabel()
         Using f As New frmMain
-            f.Show()
+            Open(f)
             For Each opener As ToolStripItem In {f.ToolStripButton2, f.ToolStripLabel1}
                 opener.PerformClick()
                 Dim history As frmHistory = Application.OpenForms.OfType(Of frmHistory).Single
@@ -197,7 +196,7 @@ Public Class MainWindowTests
     <Fact>
     Public Sub TheChartFollowsTheWindowsSize()
         Using f As New frmMain
-            f.Show()
+            Open(f)
             f.Size = New Size(f.Width + 120, f.Height + 80)
             Pump(200)
             Assert.Equal(f.PictureBox1.Size, f.PictureBox1.Image.Size)

@@ -59,6 +59,13 @@ Friend Module Support
         Return messages
     End Function
 
+    ''' <summary>
+    ''' Shows f; its Load must show no message.
+    ''' </summary>
+    Sub Open(ByVal f As Form)
+        Assert.Empty(Answering(Sub() f.Show()))
+    End Sub
+
     Private Function Find(ByVal parent As Control, ByVal fits As Func(Of Control, Boolean)) As Control
         For Each c As Control In parent.Controls
             If fits(c) Then Return c
