@@ -1,5 +1,3 @@
-Imports FirebirdSql.Data.FirebirdClient
-
 ''' <summary>
 ''' The exporters opening their own connection, on a database whose names need quoting.
 ''' </summary>
@@ -11,8 +9,7 @@ Public Class ExportTests
     ''' and a NULL in its rows.
     ''' </summary>
     Private Shared Function MakeDb() As String
-        Dim path As String = TempFile(".fdb")
-        FbConnection.CreateDatabase(New FbConnectionStringBuilder With {.DataSource = "localhost", .Database = path, .UserID = "SYSDBA", .Password = "masterkey"}.ConnectionString)
+        Dim path As String = NewDb()
         ScalarIn(path, "create table ""Order Lines"" (""Value"" integer, ""ORDER"" varchar(10), ID integer)")
         ScalarIn(path, "insert into ""Order Lines"" values (@p0, @p1, @p2)", 1, "O'Brien", 7)
         ScalarIn(path, "insert into ""Order Lines"" values (@p0, @p1, @p2)", 2, DBNull.Value, 8)

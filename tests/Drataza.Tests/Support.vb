@@ -99,8 +99,12 @@ Friend Module Support
         End Get
     End Property
 
+    Private Function ConnectionString(ByVal db As String) As String
+        Return New FbConnectionStringBuilder With {.DataSource = "localhost", .Database = db, .UserID = "SYSDBA", .Password = "masterkey"}.ConnectionString
+    End Function
+
     Function Connect(ByVal db As String) As FbConnection
-        Dim cn As New FbConnection(New FbConnectionStringBuilder With {.DataSource = "localhost", .Database = db, .UserID = "SYSDBA", .Password = "masterkey"}.ConnectionString)
+        Dim cn As New FbConnection(ConnectionString(db))
         cn.Open()
         Return cn
     End Function
@@ -123,11 +127,19 @@ Friend Module Support
     End Function
 
     ''' <summary>
+    ''' A new empty database; gives its path.
+    ''' </summary>
+    Function NewDb() As String
+        Dim db As String = TempFile(".fdb")
+        FbConnection.CreateDatabase(ConnectionString(db))
+        Return db
+    End Function
+
+    ''' <summary>
     ''' A new empty database, rebuilt from script with isql as a user would; gives its path.
     ''' </summary>
     Function Restore(ByVal script As String) As String
-        Dim db As String = TempFile(".fdb")
-        FbConnection.CreateDatabase(New FbConnectionStringBuilder With {.DataSource = "localhost", .Database = db, .UserID = "SYSDBA", .Password = "masterkey"}.ConnectionString)
+        Dim db As String = NewDb()
         Using isql As Process = Process.Start(New ProcessStartInfo("isql-fb", String.Format("-q -user SYSDBA -password masterkey -i ""{0}"" ""localhost:{1}""", script, db)) With {.UseShellExecute = False, .RedirectStandardError = True})
             isql.StandardError.ReadToEnd()
             isql.WaitForExit()
