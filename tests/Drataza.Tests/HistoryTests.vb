@@ -5,7 +5,7 @@ Imports FirebirdSql.Data.FirebirdClient
 ''' </summary>
 Public Class HistoryTests
     Private Const SavedQueries As String = "Select trim(name),qryString from queries"
-    Private Const LightQuery As String = "select tim, val from dates where vrbl = 99"
+    Private Const LightQuery As String = "select tim, val from dates where vrbl = 99 order by tim"
 
     ''' <summary>
     ''' Puts three readings of variable 99 into DATES, in place of any earlier ones.
