@@ -55,28 +55,27 @@ Public Class Display
         txtFont = New Drawing.Font("arial", 8, Drawing.FontStyle.Regular)
         ' Grid spacing is the plot width over xLC - 1 divisions. Example: x of 800 gives 32 to
         ' 768, which is 736 px over 14 divisions, about 52.6 px each.
-        For jk = 1 To xLC
+        For jk = 1 To xLC - 1
             g.DrawLine(Pens.Cyan, xor1 + CInt((xor2 - xor1) * jk / (xLC - 1)), yor1, xor1 + CInt((xor2 - xor1) * jk / (xLC - 1)), yor2)
         Next
 
         g.DrawLine(Pens.Cyan, xor1 + CInt((xor2 - xor1) * 2 / (xLC - 1)), yor2 + txtFont.Size, xor1 + CInt((xor2 - xor1) * 3 / (xLC - 1)), yor2 + txtFont.Size)
         g.DrawLine(Pens.Cyan, xor1 + CInt((xor2 - xor1) * 2 / (xLC - 1)), yor2 + 5, xor1 + CInt((xor2 - xor1) * 2 / (xLC - 1)), yor2 + txtFont.Size)
         g.DrawLine(Pens.Cyan, xor1 + CInt((xor2 - xor1) * 3 / (xLC - 1)), yor2 + 5, xor1 + CInt((xor2 - xor1) * 3 / (xLC - 1)), yor2 + txtFont.Size)
-        ' The scale bar spans one division, and its label is that division's time in seconds,
-        ' rounded by CInt to whole seconds. Example: 100 ms, BufferSize 1024 and 14 divisions give
-        ' 100 * 1023 / 14000, about 7.3, shown as 7.
-        g.DrawString(String.Format("={0:N3}s", CInt(TimeInterval * (mArr.BufferSize - 1) / (1000 * (xLC - 1)))), txtFont, Brushes.Crimson, xor1 + CInt((xor2 - xor1) * 3 / (xLC - 1)) + txtFont.Size, yor2)
+        ' The scale bar spans one division, and its label is that division's time in seconds.
+        ' Example: 100 ms, BufferSize 1024 and 14 divisions give 100 * 1023 / 14000, shown as 7.307.
+        g.DrawString(String.Format("={0:N3}s", TimeInterval * (mArr.BufferSize - 1) / (1000 * (xLC - 1))), txtFont, Brushes.Crimson, xor1 + CInt((xor2 - xor1) * 3 / (xLC - 1)) + txtFont.Size, yor2)
 
         g.DrawString(Max, txtFont, Brushes.Crimson, xor1 - Max.ToString.Length * txtFont.Size, yor1)
-        g.DrawString(String.Format("{0:N1}", (Max - Min) / 2), txtFont, Brushes.Crimson, xor1 - Max.ToString.Length * txtFont.Size, CInt(0.5 * y))
+        g.DrawString(String.Format("{0:N1}", (Max + Min) / 2), txtFont, Brushes.Crimson, xor1 - Max.ToString.Length * txtFont.Size, CInt(0.5 * y))
         g.DrawString(Min, txtFont, Brushes.Crimson, xor1 - Max.ToString.Length * txtFont.Size, yor2 - 2 * txtFont.Size)
 
         g.DrawString(Max, txtFont, Brushes.Crimson, xor2, yor1)
-        g.DrawString(String.Format("{0:N1}", (Max - Min) / 2), txtFont, Brushes.Crimson, xor2, CInt(0.5 * y))
+        g.DrawString(String.Format("{0:N1}", (Max + Min) / 2), txtFont, Brushes.Crimson, xor2, CInt(0.5 * y))
         g.DrawString(Min, txtFont, Brushes.Crimson, xor2, yor2 - 2 * txtFont.Size)
 
 
-        For jk = 1 To yLC
+        For jk = 1 To yLC - 1
             g.DrawLine(Pens.Cyan, xor1, yor1 + CInt((yor2 - yor1) * jk / (yLC - 1)), xor2, yor1 + CInt((yor2 - yor1) * jk / (yLC - 1)))
         Next
 
@@ -88,7 +87,7 @@ Public Class Display
         Dim equ1 As Boolean = False, equ2 As Boolean = False
         Dim kTx As Double = (xor2 - xor1) / (mArr.BufferSize - 1)
         ' Max must differ from Min, since their difference is the divisor. Y is yor2 minus the
-        ' value times pixels per unit.
+        ' value's height above Min times pixels per unit.
         Dim kTy As Double = (yor2 - yor1) / (Max - Min)
 
 
@@ -140,10 +139,11 @@ Public Class Display
                     End If
 
                     jk = xor2 - CInt(kTx * t1.TotalMilliseconds / TimeInterval)
-                    v1 = yor2 - CInt(mArr(j)(b).val * kTy)
-                    v0 = yor2 - CInt(mArr(j)(b - 1).val * kTy)
+                    v1 = yor2 - CInt((mArr(j)(b).val - Min) * kTy)
+                    v0 = yor2 - CInt((mArr(j)(b - 1).val - Min) * kTy)
                     g.DrawLine(Pen1, a, v1, jk, v0)
                 Next
+                Pen1.Dispose()
             End If
         Next
 
@@ -182,6 +182,7 @@ Public Class Display
         g.DrawString(d1, txtFont, Brushes.Cyan, CInt(0.5 * x) - 4 * txtFont.Size, 0)
 
 
+        txtFont.Dispose() : LineC.Dispose() : Ptext.Dispose()
         g.Dispose()
     End Sub
 
@@ -189,8 +190,8 @@ Public Class Display
         mArr.SetDataTable(dt)
         ' Spreads all rows across the width as BufferSize - 1 intervals. Example: 2048 rows over
         ' 204.7 s give 100 ms per interval. This must follow SetDataTable, which sets BufferSize
-        ' to the row count.
-        TimeInterval = mArr.MaximumT.Subtract(mArr.MinimumT).TotalMilliseconds / (mArr.BufferSize - 1)
+        ' to the row count. A single row has no interval and keeps the last one.
+        If mArr.BufferSize > 1 Then TimeInterval = mArr.MaximumT.Subtract(mArr.MinimumT).TotalMilliseconds / (mArr.BufferSize - 1)
         d = mArr.MinimumT
         Draw()
     End Sub
@@ -416,6 +417,16 @@ Public Class Display
             Next
         End Sub
 
+        ''' <summary>
+        ''' A time column's value as a Date: a TimeSpan, or a UInt32 or UInt64 count of milliseconds,
+        ''' is taken as that long after Date's start.
+        ''' </summary>
+        Private Shared Function ToTime(ByVal v As Object) As Date
+            If TypeOf v Is TimeSpan Then Return Date.MinValue.Add(v)
+            If TypeOf v Is UInt32 OrElse TypeOf v Is UInt64 Then Return Date.MinValue.AddMilliseconds(v)
+            Return v
+        End Function
+
         Public Sub SetDataTable(ByVal dt As DataTable)
             ' The old series are cleared before the table is checked, so a table with no rows or
             ' an unsupported first column leaves the chart empty.
@@ -471,10 +482,10 @@ Public Class Display
                                 imyArr = Me.AddCollection(i)
                                 imyArr.Name = dt.Columns(i).ColumnName
                                 ' Tables longer than the default 1024 rows get a larger ring so
-                                ' that no row is overwritten.
+                                ' that no row is overwritten. A null cell gives no point.
                                 If dt.Rows.Count > 1024 Then imyArr.Buffer = dt.Rows.Count
                                 For j = 0 To dt.Rows.Count - 1
-                                    imyArr.Add(dt.Rows(j)(0), dt.Rows(j)(i))
+                                    If Not IsDBNull(dt.Rows(j)(i)) Then imyArr.Add(ToTime(dt.Rows(j)(0)), dt.Rows(j)(i))
                                 Next
                                 imyArr = Nothing
                             Case Type.GetType("System.Char"), _

@@ -240,6 +240,7 @@ Public Class FirebirdToExcel
                 dt.Locale = Thread.CurrentThread.CurrentCulture
                 Dim da As New FirebirdSql.Data.FirebirdClient.FbDataAdapter(sql.ToString, cn)
                 da.Fill(dt)
+                da.Dispose()
                 dt.TableName = Pair.Key
                 Ds.Tables.Add(dt)
             End If
@@ -822,7 +823,7 @@ Public Class FirebirdToExcel
         Dim i As Integer() = {1, 2, 3, 4, 5, 6, 7, 8, 9, 10, _
                               11, 12, 13, 14, 15, 16, 17, 18, 19, 20, _
                               21, 22, 23, 24, 25, 26, 27, 28, 29, 30, _
-                              31, 32, 33, 35, 37, 38, 39, 40, 41, 42, _
+                              31, 32, 33, 34, 35, 37, 38, 39, 40, 41, 42, _
                               43, 44, 45, 46, 47, 58, 59, 60, 61, 62, _
                               63, 64, 91, 92, 93, 94, 96, 123, 124, 125, _
                               126, 127, 128, 129, 130, 131, 132, 133, 134, 135, _

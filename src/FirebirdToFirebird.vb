@@ -779,13 +779,14 @@ Public Class FirebirdToFirebird
         Dim da As New FbDataAdapter(sel.ToString, cn)
         dt = New DataTable
         da.Fill(dt)
+        da.Dispose()
 
-        ' The thread culture is set to en-US and not restored. Decimal and date ToString calls
-        ' here, and everything the thread does later, use en-US formatting.
-        Dim oldCultureInfo As Globalization.CultureInfo = New Globalization.CultureInfo("en-US")
-        System.Threading.Thread.CurrentThread.CurrentCulture = oldCultureInfo
+        ' The thread culture is en-US while the rows are written, so decimal and date ToString
+        ' calls here use en-US formatting; the caller's culture is set back at the end.
+        Dim oldCultureInfo As Globalization.CultureInfo = System.Threading.Thread.CurrentThread.CurrentCulture
+        System.Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-US")
         ' A table with no rows gets no INSERT. CreateTables still appends its COMMIT.
-        If dt.Rows.Count < 1 Then Return
+        If dt.Rows.Count < 1 Then System.Threading.Thread.CurrentThread.CurrentCulture = oldCultureInfo : Return
         'Create Insert Scripts
         Dim insert As New StringBuilder("INSERT INTO ")
         insert.Append(tableName)
@@ -833,6 +834,7 @@ Public Class FirebirdToFirebird
             _Txt.Append(");")
             _Txt.Append(vbCrLf)
         Next
+        System.Threading.Thread.CurrentThread.CurrentCulture = oldCultureInfo
 
     End Sub
     Private Function PrepareCustomString(ByVal Dr As String, ByVal Type As String, ByVal NeedQuote As Boolean) As String

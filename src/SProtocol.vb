@@ -30,14 +30,15 @@ Public Class SProtocol
 
     ''' <summary>
     ''' Runs on a thread-pool thread, so MessageReceive handlers run off the UI thread. Collects
-    ''' 8-byte frames and waits up to 200 ms after the last byte for the rest.
+    ''' 8-byte frames and waits up to 200 ms after the last byte for the rest; a frame still partial
+    ''' then is completed by the next call. A failure drops the frame begun and shows its message.
     ''' </summary>
     Private Sub SProtocol_DataReceived(value As Object, e As System.IO.Ports.SerialDataReceivedEventArgs) Handles MyClass.DataReceived
         On Error GoTo L0
         Dim i As Integer
         Dim Tout As TimeSpan
         Dim tIME As Date
-        BytesCount = 8
+        BytesCount = 8 - MainBuffer.Count
         Tout = New TimeSpan(100)
         tIME = Now()
         Tout = tIME.Subtract(Now())
@@ -72,6 +73,8 @@ Public Class SProtocol
 Exit_DataReceived:
         Exit Sub
 L0:
+        MainBuffer = New ArrayList()
+        MsgBox(Err.Description)
     End Sub
 
     Private Sub r_Close() Handles MyClass.CanClose
@@ -121,10 +124,10 @@ L0:
 #Enable Warning IDE1006 ' naming style
         Dim val As Long
 
-        val = CShort(b(0)) << 8
-        val = val Or (CShort(b(1)) << 0)
-        val = val Or (CShort(b(2)) << 8)
-        val = val Or (CShort(b(3)))
+        val = CLng(b(0)) << 24
+        val = val Or (CLng(b(1)) << 16)
+        val = val Or (CLng(b(2)) << 8)
+        val = val Or (CLng(b(3)))
         Return val
     End Function
 

@@ -35,8 +35,9 @@ Public Class ExcelFiller
             Else
                 WB.Worksheets.Add(After:=WB.Worksheets(WB.Worksheets.Count)).Name = DT.TableName.Trim(trim)
             End If
-            ' This lookup must use the same trimmed name that was given to the sheet above.
-            sh = ExcelApp.Worksheets(DT.TableName.Trim(trim))
+            ' The sheet named above is the last one, whether or not its name was taken: a new workbook
+            ' keeps sheet 1 alone, and a new sheet is added at the end.
+            sh = WB.Worksheets(WB.Worksheets.Count)
             For col = 0 To DT.Columns.Count - 1
                 sh.Cells(1, col + 1) = DT.Columns(col).ColumnName
             Next

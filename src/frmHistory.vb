@@ -30,6 +30,10 @@ Public Class frmHistory
 
     Private Sub Button1_Click(sender As Object, e As EventArgs)
     End Sub
+
+    Private Sub frmHistory_FormClosed(sender As Object, e As FormClosedEventArgs) Handles Me.FormClosed
+        cn.Dispose()
+    End Sub
     ''' <summary>
     ''' Skips every SizeChanged that fires before Load has created img (during InitializeComponent,
     ''' and under Mono once more from auto-scaling); resizing then would act on Nothing.
@@ -74,7 +78,7 @@ Public Class frmHistory
     Private Sub ToolStripButton4_Click(sender As Object, e As EventArgs) Handles ToolStripButton4.Click
         SaveFileDialog1.Filter = "sql file|*.sql"
         SaveFileDialog1.Title = "Save File"
-        SaveFileDialog1.ShowDialog()
+        If SaveFileDialog1.ShowDialog() <> DialogResult.OK Then Exit Sub
         If SaveFileDialog1.FileName <> "" Then
             Dim fs As IO.FileStream = CType(SaveFileDialog1.OpenFile(), IO.FileStream)
             Dim file As String = SaveFileDialog1.FileName
@@ -94,7 +98,7 @@ Public Class frmHistory
             bu.Tables("QUERIES").Columns(0).IsAutoincrement = True
             bu.Tables("VARIABLES").Columns(0).IsAutoincrement = True
             Dim m As String = bu.Export
-            m &= vbCrLf & "CREATE INDEX ixVal on table dates(val);" & "COMMIT;"
+            m &= vbCrLf & "CREATE INDEX ixVal on dates(val);" & "COMMIT;"
             IO.File.WriteAllText(file, m)
 
         End If
@@ -104,7 +108,7 @@ Public Class frmHistory
     Private Sub ToolStripButton5_Click(sender As Object, e As EventArgs) Handles ToolStripButton5.Click
         SaveFileDialog1.Filter = "Excel File (*.xlsx)|*.xlsx|Excel File (*.xls)|*.xls"
         SaveFileDialog1.Title = "Save File"
-        SaveFileDialog1.ShowDialog()
+        If SaveFileDialog1.ShowDialog() <> DialogResult.OK Then Exit Sub
         If SaveFileDialog1.FileName <> "" Then
             Dim file As String = SaveFileDialog1.FileName
 

@@ -13,6 +13,10 @@ Public Class frmMain
     Dim bManual As Byte = 0
     Dim bL1 As Byte = 0
     Private canInsert As Short = 1
+    ''' <summary>
+    ''' True while a poll reply sets nuOn or nuOff, so that their change handlers write nothing back.
+    ''' </summary>
+    Dim fromBoard As Boolean = False
 
 
     Public Enum variables
@@ -39,7 +43,8 @@ Public Class frmMain
     Private WithEvents com As New Modbus_S.Modbus
     ''' <summary>
     ''' Row index is the enum value. Column 0 is the start register and column 1 is the register
-    ''' count. DELAY takes registers 9 and 10, so the rows after it start at 11.
+    ''' count. DELAY takes registers 9 and 10, so the rows after it start at 11, where the board
+    ''' holds LOAD before SAVE, as map_Register lists them.
     ''' </summary>
     Private map_Variables(,) As Integer = {{variables.SYSTEM, 1}, _
                                            {variables.LIGHT_ON, 1}, _
@@ -51,8 +56,8 @@ Public Class frmMain
                  {variables.PRESSURE_OFF, 1}, _
                  {variables.PRESSURE_SETPOINT, 1}, _
                   {variables.DELAY, 2}, _
-                {11, 1}, _
                 {12, 1}, _
+                {11, 1}, _
                 {13, 1}}
     Private map_Register() As Integer = {variables.SYSTEM, _
                    variables.LIGHT_ON, _
@@ -320,11 +325,13 @@ onError:
     End Sub
 
     Private Sub nuOff_ValueChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles nuOff.ValueChanged
+        If fromBoard Then Exit Sub
         com.SendFc16(1, map_Variables(variables.LIGHT_OFF, 0), map_Variables(variables.LIGHT_OFF, 1), New UInt16() {Convert.ToUInt32(nuOff.Value)})
 
     End Sub
 
     Private Sub nuOn_ValueChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles nuOn.ValueChanged
+        If fromBoard Then Exit Sub
         com.SendFc16(1, map_Variables(variables.LIGHT_ON, 0), map_Variables(variables.LIGHT_ON, 1), New UInt16() {Convert.ToUInt32(nuOn.Value)})
     End Sub
 
@@ -388,9 +395,11 @@ onError:
     Private Function On_LIGHT_ON_Read(ByVal b() As Byte, ByVal t As DateTime) As Long
         Dim val As Long = (CLng(b(0)) << 8) Or b(1)
         nuOn.Tag = t
-        ' Setting Value raises nuOn_ValueChanged when it differs, which writes the value back to
-        ' the board. A value above Maximum (1023) throws.
+        ' Setting Value raises nuOn_ValueChanged when it differs, which writes nothing back, so a
+        ' reply sent before the user's change can't undo it. A value above Maximum (1023) throws.
+        fromBoard = True
         nuOn.Value = val
+        fromBoard = False
         dImg.NewPoint(1, t, val)
         Return val
     End Function
@@ -398,9 +407,11 @@ onError:
     Private Function On_LIGHT_OFF_Read(ByVal b() As Byte, ByVal t As DateTime) As Long
         Dim val As Long = (CLng(b(0)) << 8) Or b(1)
         nuOff.Tag = t
-        ' Setting Value raises nuOff_ValueChanged when it differs, which writes the value back to
-        ' the board. A value above Maximum (1023) throws.
+        ' Setting Value raises nuOff_ValueChanged when it differs, which writes nothing back, so a
+        ' reply sent before the user's change can't undo it. A value above Maximum (1023) throws.
+        fromBoard = True
         nuOff.Value = val
+        fromBoard = False
         dImg.NewPoint(2, t, val)
         Return val
     End Function

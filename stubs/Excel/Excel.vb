@@ -109,10 +109,14 @@ Public Class Sheets
     End Property
 
     ''' <summary>
-    ''' A new empty sheet, after the sheet given or else at the end.
+    ''' A new empty sheet named SheetN with the first free N, after the sheet given or else at the end.
     ''' </summary>
     Public Function Add(Optional ByVal After As Object = Nothing) As Worksheet
-        Dim sh As New Worksheet(Me) With {.Name = "Sheet" & (list.Count + 1)}
+        Dim n As Integer = list.Count + 1
+        Do While Item("Sheet" & n) IsNot Nothing
+            n += 1
+        Loop
+        Dim sh As New Worksheet(Me) With {.Name = "Sheet" & n}
         list.Insert(If(After Is Nothing, list.Count, list.IndexOf(CType(After, Worksheet)) + 1), sh)
         Return sh
     End Function
@@ -124,7 +128,21 @@ End Class
 
 Public Class Worksheet
     Private ReadOnly owner As Sheets
+    Private sheetName As String
+
+    ''' <summary>
+    ''' As in Excel, a name another sheet of the workbook has (ignoring case) is refused.
+    ''' </summary>
     Public Property Name As String
+        Get
+            Return sheetName
+        End Get
+        Set(ByVal value As String)
+            Dim other As Worksheet = owner.Item(value)
+            If other IsNot Nothing AndAlso other IsNot Me Then Throw New ArgumentException("That name is already taken.")
+            sheetName = value
+        End Set
+    End Property
     ''' <summary>
     ''' The cells that were given a value, by row and column, in row order.
     ''' </summary>

@@ -50,6 +50,13 @@ Public Class HistoryTests
             Dim messages = Answering(Sub() f.ToolStripButton2.PerformClick())
             Assert.Single(messages)
             Assert.Contains("NOWHERE", messages(0))
+            ' A TIME first column is charted too, and a single row keeps the chart's time scale.
+            f.TextBox1.Text = "select time '10:00:00', 100 from rdb$database union all select time '10:00:05', 600 from rdb$database"
+            Assert.Empty(Answering(Sub() f.ToolStripButton2.PerformClick()))
+            Assert.True(Drawn(f.picturebox1.Image, Color.Red))
+            f.TextBox1.Text = "select tim, val from dates where vrbl = 99 rows 1"
+            Assert.Empty(Answering(Sub() f.ToolStripButton2.PerformClick()))
+            Assert.Equal(5000.0, Field(Of Display)(f, "img").TimeInterval)
             f.TextBox1.Text = LightQuery
             f.ToolStripButton2.PerformClick()
             Assert.Equal({100L, 400L, 700L}, Rows(f).Rows.Cast(Of DataRow).Select(Function(r) CLng(r("VAL"))))
@@ -74,13 +81,17 @@ Public Class HistoryTests
     End Sub
 
     <Fact>
-    Public Sub BackUpSavesAScriptThatRebuildsTheDatabase()
+    Public Sub BackUpSavesAScriptThatRebuildsTheDatabaseAndCancelSavesNothing()
         Dim script As String = TempFile(".sql")
         Using f As New frmHistory
             Open(f)
             Answering(Sub() f.ToolStripButton4.PerformClick(), script)
+            File.SetLastWriteTime(script, New Date(2000, 1, 1))
+            Answering(Sub() f.ToolStripButton4.PerformClick(), Cancel)
+            Assert.Equal(New Date(2000, 1, 1), File.GetLastWriteTime(script))
         End Using
         Dim copy As String = Restore(script)
+        Assert.Equal(1, CInt(ScalarIn(copy, "select count(*) from rdb$indices where rdb$index_name = 'IXVAL'")))
         Dim same As String = "select (select count(*) || ' ' || sum(val) || ' ' || sum(vrbl) || ' ' || sum(datediff(second from timestamp '2000-01-01' to tim)) from dates)" &
             " || (select ' ' || count(*) || ' ' || sum(id) || ' ' || list(qrystring) from queries) || (select ' ' || sum(id) || ' ' || list(name) from variables) from rdb$database"
         Assert.Equal(Scalar(same), ScalarIn(copy, same))
@@ -97,10 +108,15 @@ Public Class HistoryTests
             f.TextBox1.Text = LightQuery
             Assert.Equal({"Name not unique"}, Answering(Sub() f.ToolStripButton5.PerformClick(), book, "DATES", "Light"))
             Answering(Sub() f.ToolStripButton5.PerformClick(), book, "Light again")
+            ' A cancelled dialog exports nothing; a sheet name the book holds leaves that sheet as it was.
+            Answering(Sub() f.ToolStripButton5.PerformClick(), Cancel, "Cancelled")
+            f.TextBox1.Text = "select 1 as one from rdb$database"
+            Answering(Sub() f.ToolStripButton5.PerformClick(), book, "Light")
             Answering(Sub() f.ToolStripButton5.PerformClick(), other, "")
         End Using
         Dim lines() As String = File.ReadAllLines(book)
-        Assert.Equal({"Sheet" & vbTab & "Light", "Sheet" & vbTab & "Light again"}, lines.Where(Function(l) l.StartsWith("Sheet")))
+        Assert.Equal({"Sheet" & vbTab & "Light", "Sheet" & vbTab & "Light again", "Sheet" & vbTab & "Sheet3"}, lines.Where(Function(l) l.StartsWith("Sheet")))
+        Assert.Equal({"R1C1" & vbTab & "ONE", "R2C1" & vbTab & "1"}, lines.SkipWhile(Function(l) l <> "Sheet" & vbTab & "Sheet3").Skip(1))
         Assert.Equal({"R1C1" & vbTab & "TIM", "R1C2" & vbTab & "VAL"}, lines.Skip(1).Take(2))
         Assert.Equal("R4C2" & vbTab & "700", lines(8))
         Assert.DoesNotContain(File.ReadAllLines(other), Function(l) l.StartsWith("R"))

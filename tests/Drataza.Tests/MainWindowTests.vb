@@ -109,16 +109,23 @@ Public Class MainWindowTests
     End Sub
 
     <Fact>
-    Public Sub OnAndOffValuesAreWrittenToTheBoard()
+    Public Sub OnAndOffValuesAreWrittenToTheBoardAndAnOlderPollLeavesThem()
         WithBoard(
             Sub(f)
+                ' One poll, as Begin Msg's timer makes it, shows the board's values in the boxes.
+                Handle(f, "Timer1_Tick", f.Timer1, EventArgs.Empty)
+                Pump(500)
+                Dim onValue As Integer = 301 + CInt(f.nuOn.Value) Mod 2, offValue As Integer = 201 + CInt(f.nuOff.Value) Mod 2
                 Dim writes As Integer
                 BoardTable(writes)
-                f.nuOn.Value = 301 + CInt(f.nuOn.Value) Mod 2
-                Assert.Equal(CInt(f.nuOn.Value), NextTable(writes)(1))
+                f.nuOn.Value = onValue
+                Assert.Equal(onValue, NextTable(writes)(1))
+                ' A poll sent before the change to Off Value is answered with the old values after it.
                 BoardTable(writes)
-                f.nuOff.Value = 201 + CInt(f.nuOff.Value) Mod 2
-                Assert.Equal(CInt(f.nuOff.Value), NextTable(writes)(2))
+                Handle(f, "Timer1_Tick", f.Timer1, EventArgs.Empty)
+                f.nuOff.Value = offValue
+                Pump(500)
+                Assert.Equal({onValue, offValue}, NextTable(writes).Skip(1).Take(2))
             End Sub)
     End Sub
 
@@ -147,10 +154,10 @@ Public Class MainWindowTests
                 Dim writes As Integer
                 BoardTable(writes)
                 f.Button2.PerformClick()
-                Assert.Equal(1, NextTable(writes)(11))
+                Assert.Equal(1, NextTable(writes)(12))
                 BoardTable(writes)
                 f.btLoad.PerformClick()
-                Assert.Equal(1, NextTable(writes)(12))
+                Assert.Equal(1, NextTable(writes)(11))
             End Sub)
     End Sub
 

@@ -38,4 +38,16 @@ Public Class RulesTests
         Assert.True(Enumerable.Range(83, 5).Any(lime))
         Assert.False(Enumerable.Range(519, 5).Any(lime))
     End Sub
+
+    <Fact>
+    Public Sub ChartPlacesValuesBetweenItsMinimumAndMaximum()
+        Dim chart As New Display(800, 600) With {.Minimum_Y = 100, .Maximum_Y = 200}
+        chart.AddVariable(1, Color.Lime, "x")
+        For i As Integer = 0 To 9
+            chart.NewPoint(1, Date.Now.AddMilliseconds(100 * i), 150)
+        Next
+        ' Halfway up the plot, which runs from y 18 to 576.
+        Dim image As New Bitmap(chart.GetImage)
+        Assert.True(Enumerable.Range(295, 5).Any(Function(y) image.GetPixel(764, y).ToArgb = Color.Lime.ToArgb))
+    End Sub
 End Class

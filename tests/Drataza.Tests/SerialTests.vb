@@ -22,11 +22,11 @@ Public Class SerialTests
     End Sub
 
     ''' <summary>
-    ''' Its MessageReceive hangs on SerialPort.DataReceived, which Mono never raises, so only what
-    ''' it sends is tried here.
+    ''' Its MessageReceive hangs on SerialPort.DataReceived, which Mono never raises, so the test
+    ''' calls the handler of that event itself, once for each part of a frame that arrives split.
     ''' </summary>
     <Fact>
-    Public Sub SProtocolSendsWholeFrames()
+    Public Sub SProtocolSendsWholeFramesAndReadsASplitOneBack()
         Using pty As New PtyPair, port As New SProtocol
             port.PortName = pty.Port
             ' Mono's SerialPort has no DiscardNull setter: Connect opens the port, then shows "Problem
@@ -35,6 +35,14 @@ Public Class SerialTests
             Assert.True(port.IsOpen)
             port.SendMessage(3, SProtocol.sOa.sSet, 258)
             Assert.Equal(New Byte() {&HF0, 1, 3, 0, 0, 1, 2, &HF7}, pty.Receive(8))
+            Dim got As New List(Of Long)
+            AddHandler port.MessageReceive, Sub(var, type, val) got.AddRange({CLng(var), CLng(type), val})
+            For Each part As Byte() In {New Byte() {&HF0, 3, 1}, New Byte() {1, 2, 3, 4, &HF7}}
+                pty.Send(part)
+                Pump(100)
+                Handle(port, "SProtocol_DataReceived", port, Nothing)
+            Next
+            Assert.Equal({3L, 1L, &H1020304L}, got)
             port.Disconnect()
             Assert.False(port.IsOpen)
         End Using

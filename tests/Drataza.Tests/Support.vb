@@ -27,9 +27,15 @@ Friend Module Support
     End Sub
 
     ''' <summary>
+    ''' The answer that presses a dialog's cancel button.
+    ''' </summary>
+    Public Const Cancel As String = Nothing
+
+    ''' <summary>
     ''' Runs act while a timer on this thread answers the modal dialogs it opens: a message box gets
     ''' its first button and its text is kept; any other dialog gets the next answer typed into its
-    ''' first text or editable combo box, then its accept button. Gives the message boxes' texts.
+    ''' first text or editable combo box, then its accept button, or for Cancel its cancel button.
+    ''' Gives the message boxes' texts.
     ''' </summary>
     Function Answering(ByVal act As Action, ParamArray answers() As String) As List(Of String)
         Dim messages As New List(Of String)
@@ -45,6 +51,9 @@ Friend Module Support
                         If f.GetType.Name = "MessageBoxForm" Then
                             messages.Add(Field(Of String)(f, "msgbox_text"))
                             accept = Field(Of Button())(f, "buttons")(0)
+                        ElseIf pending.Peek Is Nothing Then
+                            pending.Dequeue()
+                            accept = CType(f.CancelButton, Button)
                         Else
                             Find(f, Function(c) TypeOf c Is TextBox OrElse TypeOf c Is ComboBox AndAlso CType(c, ComboBox).DropDownStyle = ComboBoxStyle.DropDown).Text = pending.Dequeue
                             accept = CType(f.AcceptButton, Button)
@@ -82,6 +91,13 @@ Friend Module Support
         Dim b As New Bitmap(image)
         Return Enumerable.Range(0, b.Width).Any(Function(x) Enumerable.Range(0, b.Height).Any(Function(y) b.GetPixel(x, y).ToArgb = c.ToArgb))
     End Function
+
+    ''' <summary>
+    ''' Calls a private event handler of the program's own, as its event would.
+    ''' </summary>
+    Sub Handle(ByVal owner As Object, ByVal handler As String, ByVal sender As Object, ByVal e As EventArgs)
+        owner.GetType.GetMethod(handler, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(owner, {sender, e})
+    End Sub
 
     ''' <summary>
     ''' A private field of the program's own, as the form holds it.
