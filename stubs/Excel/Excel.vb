@@ -6,26 +6,10 @@
 
 <System.Runtime.InteropServices.ProgId("Excel.Application")>
 Public Class Application
-    Public ReadOnly Property Workbooks As New Workbooks(Me)
-    Friend Property ActiveWorkbook As Workbook
-
-    ''' <summary>
-    ''' The sheets of the workbook opened or added last.
-    ''' </summary>
-    Public ReadOnly Property Worksheets As Sheets
-        Get
-            Return ActiveWorkbook.Worksheets
-        End Get
-    End Property
+    Public ReadOnly Property Workbooks As New Workbooks
 End Class
 
 Public Class Workbooks
-    Private ReadOnly app As Application
-
-    Friend Sub New(ByVal owner As Application)
-        app = owner
-    End Sub
-
     ''' <summary>
     ''' A new workbook with Excel's three default sheets.
     ''' </summary>
@@ -34,7 +18,6 @@ Public Class Workbooks
         For i As Integer = 1 To 3
             wb.Worksheets.Add()
         Next
-        app.ActiveWorkbook = wb
         Return wb
     End Function
 
@@ -51,7 +34,6 @@ Public Class Workbooks
                 sh.Cells(CInt(rc(0)), CInt(rc(1))) = Unescape(parts(1))
             End If
         Next
-        app.ActiveWorkbook = wb
         Return wb
     End Function
 
