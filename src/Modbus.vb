@@ -4,7 +4,7 @@ Imports System.Threading
 Namespace Modbus_S
     ''' <summary>
     ''' Modbus RTU master on a serial port. Replies are read on a thread of its own, since Mono never
-    ''' raises DataReceived; each whole reply frame whose CRC checks out is handed to MessageRecived
+    ''' raises DataReceived; each whole reply frame whose CRC checks out is handed to MessageReceived
     ''' on that thread, which ends once the port is closed.
     ''' </summary>
     Public Class Modbus
@@ -14,7 +14,7 @@ Namespace Modbus_S
         ''' b is the whole reply: address, function, then byte count and data (function 3), start
         ''' and count (function 16) or the exception code in b(2), and the CRC.
         ''' </summary>
-        Public Event MessageRecived(ByVal b() As Byte)
+        Public Event MessageReceived(ByVal b() As Byte)
 
         Public Sub Connect(ByVal port As String, ByVal baud As Integer, ByVal bits As Integer, ByVal par As Parity, ByVal stopBit As StopBits)
             PortName = port
@@ -90,7 +90,7 @@ Namespace Modbus_S
                 Dim n As Integer = FrameLength(frame)
                 If frame.Count = n Then
                     If Crc16(frame.ToArray, n - 2) = (frame(n - 2) Or (CInt(frame(n - 1)) << 8)) Then
-                        RaiseEvent MessageRecived(frame.ToArray)
+                        RaiseEvent MessageReceived(frame.ToArray)
                     End If
                     frame.Clear()
                 End If

@@ -10,7 +10,7 @@ Public Class frmHistory
     Dim cn As FirebirdSql.Data.FirebirdClient.FbConnection
     Dim img As Display
 
-    Private Sub Form2_Load(sender As Object, e As EventArgs) Handles Me.Load
+    Private Sub frmHistory_Load(sender As Object, e As EventArgs) Handles Me.Load
         Try
             ' Copying from the grid includes the header row.
             DataGridView1.ClipboardCopyMode = DataGridViewClipboardCopyMode.EnableAlwaysIncludeHeaderText

@@ -127,7 +127,7 @@ Public Class frmMain
         End If
     End Sub
 
-    Private Sub Form1_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub frmMain_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         On Error GoTo onError
         dImg = New Display(PictureBox1.Width, PictureBox1.Height)
         dImg.AddVariable(3, Color.Lime, "Light Read")
@@ -335,7 +335,7 @@ onError:
         com.SendFc16(1, map_Variables(variables.LIGHT_ON, 0), map_Variables(variables.LIGHT_ON, 1), New UInt16() {Convert.ToUInt32(nuOn.Value)})
     End Sub
 
-    Private Sub com_MessageReceive(ByVal b() As Byte) Handles com.MessageRecived
+    Private Sub com_MessageReceived(ByVal b() As Byte) Handles com.MessageReceived
         ' ProcessMessage updates controls, so it must run on the UI thread. Invoke waits until it
         ' returns.
         Me.Invoke(New MsgReceive(AddressOf ProcessMessage), New Object() {b})

@@ -8,7 +8,7 @@ Public Class SerialTests
     Public Sub ModbusDropsRepliesWithABadCrcOrCutOffBySilence()
         Using pty As New PtyPair, com As New Drataza.Modbus_S.Modbus
             Dim replies As New Concurrent.ConcurrentQueue(Of Byte())
-            AddHandler com.MessageRecived, Sub(b) replies.Enqueue(b)
+            AddHandler com.MessageReceived, Sub(b) replies.Enqueue(b)
             com.Connect(pty.Port, 115200, 8, Parity.Space, StopBits.One)
             pty.Send({1, 3, 2, 0, 5, &H78, &H48})
             pty.Send({1, 3, 2})
