@@ -7,7 +7,7 @@ Imports System.Data
 Public Class DBTable
 
     Private P_Columns As ClsCLm
-    Private P_NAme As String
+    Private P_Name As String
     Private _DBTarget As String
     Private _dt As DataTable
     Private _SysTMap As Hashtable
@@ -65,10 +65,10 @@ Public Class DBTable
 
     Public Property Name() As String
         Get
-            Return P_NAme
+            Return P_Name
         End Get
         Set(ByVal Value As String)
-            P_NAme = Value
+            P_Name = Value
         End Set
 
     End Property

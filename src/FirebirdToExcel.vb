@@ -10,7 +10,7 @@ Public Class FirebirdToExcel
 
     Private _Txt As New StringBuilder("")
     Private _ForeignsTxt As New StringBuilder("")
-    Private _Q As Boolean
+    Private _UseQuotes As Boolean
 
     Private _CurrentDb As String = "postgres"
     Private _CurrentSchema As String = "public"
@@ -21,7 +21,7 @@ Public Class FirebirdToExcel
     Private P_Definition As Boolean = True
     Private P_Data As Boolean = True
 
-    Private h_TAbles As Generic.SortedList(Of String, DBTable)
+    Private h_Tables As Generic.SortedList(Of String, DBTable)
 
 
 
@@ -31,26 +31,26 @@ Public Class FirebirdToExcel
     ''' </summary>
     Shadows Property SetTables(ByVal Name As String) As Boolean
         Get
-            Return h_TAbles(Name).IsSelected
+            Return h_Tables(Name).IsSelected
         End Get
         Set(ByVal value As Boolean)
-            h_TAbles(Name).IsSelected = value
+            h_Tables(Name).IsSelected = value
         End Set
     End Property
 
     Public Property UseQuotes() As Boolean
         Get
-            Return _Q
+            Return _UseQuotes
         End Get
         Set(ByVal value As Boolean)
-            _Q = value
+            _UseQuotes = value
         End Set
     End Property
 
     Shadows ReadOnly Property Tables As Generic.SortedList(Of String, DBTable)
 
         Get
-            Return h_TAbles
+            Return h_Tables
         End Get
     End Property
 
@@ -92,7 +92,7 @@ Public Class FirebirdToExcel
 
         ' The keyword tables must exist before LoadTables, because LoadColumns calls QuoteName,
         ' which reads them.
-        initreservHirebird()
+        initReservFirebird()
         LoadTables()
 
     End Sub
@@ -107,7 +107,7 @@ Public Class FirebirdToExcel
         Database = cn.Database
 
         ' Same order as the other constructor. The keyword tables come before LoadTables.
-        initreservHirebird()
+        initReservFirebird()
         LoadTables()
 
     End Sub
@@ -134,11 +134,11 @@ Public Class FirebirdToExcel
     Private Sub LoadTables()
 
         ' RDB$SYSTEM_FLAG=0 keeps only user-defined relations.
-        Dim cmd = New FirebirdSql.Data.FirebirdClient.FbDataAdapter(" SELECT RDB$RELATION_NAME FROM RDB$RELATIONS  WHERE RDB$SYSTEM_FLAG=0", cn)
+        Dim da = New FirebirdSql.Data.FirebirdClient.FbDataAdapter(" SELECT RDB$RELATION_NAME FROM RDB$RELATIONS  WHERE RDB$SYSTEM_FLAG=0", cn)
         Dim tbl As New DataTable
-        cmd.Fill(tbl)
+        da.Fill(tbl)
         ' The list is rebuilt from scratch, and every table and column starts selected again.
-        h_TAbles = New Generic.SortedList(Of String, DBTable)
+        h_Tables = New Generic.SortedList(Of String, DBTable)
         For Each dr As DataRow In tbl.Rows
             Dim tbid As String = CStr(dr(0)).Trim
             Dim tb As New DBTable
@@ -146,7 +146,7 @@ Public Class FirebirdToExcel
             tb.DBTarget = "Excel"
             tb.IsSelected = True
             ' SortedList.Add throws ArgumentException on a duplicate name.
-            h_TAbles.Add(tbid, tb)
+            h_Tables.Add(tbid, tb)
         Next
         LoadColumns()
     End Sub
@@ -165,7 +165,7 @@ Public Class FirebirdToExcel
         End Get
         Set(ByVal Value As String)
             _CurrentSchema = Value
-            ' Reloading rebuilds h_TAbles, so queries added with AddQueries and any table or
+            ' Reloading rebuilds h_Tables, so queries added with AddQueries and any table or
             ' column selection are lost.
             LoadTables()
         End Set
@@ -204,8 +204,8 @@ Public Class FirebirdToExcel
         Dim Ds As New DataSet
         Ds.Locale = Thread.CurrentThread.CurrentCulture
 
-        ' Tables are visited in key order, since h_TAbles is sorted by name.
-        For Each Pair As Generic.KeyValuePair(Of String, DBTable) In h_TAbles
+        ' Tables are visited in key order, since h_Tables is sorted by name.
+        For Each Pair As Generic.KeyValuePair(Of String, DBTable) In h_Tables
             Dim sql As New StringBuilder("")
             Dim t As DBTable = Pair.Value
             If t.IsSelected Then
@@ -255,7 +255,7 @@ Public Class FirebirdToExcel
 
     Private Sub LoadColumns()
 
-        For Each kvp As Generic.KeyValuePair(Of String, DBTable) In h_TAbles
+        For Each kvp As Generic.KeyValuePair(Of String, DBTable) In h_Tables
             Dim Dt As DataTable = cn.GetSchema("Columns", New String() {Nothing, Nothing, kvp.Key, Nothing})
             Dim t As Boolean = False
             Dim diff As Boolean = False
@@ -717,7 +717,7 @@ Public Class FirebirdToExcel
         da.Dispose()
         ' A name already used by a table or query throws ArgumentException, and the query has
         ' already been executed by then.
-        h_TAbles.Add(qryName, t)
+        h_Tables.Add(qryName, t)
 
     End Sub
 
@@ -798,7 +798,7 @@ Public Class FirebirdToExcel
         Return ar
     End Function
 
-    Private Sub initreservHirebird()
+    Private Sub initReservFirebird()
         Dim ar() As String = ReservedWords()
 
         ' Case-insensitive, so "order" matches ORDER.

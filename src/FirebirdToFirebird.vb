@@ -9,7 +9,7 @@ Public Class FirebirdToFirebird
     Private _Txt As New System.Text.StringBuilder("")
     Private _ForeignsTxt As New System.Text.StringBuilder("")
     Private _DropTxt As New System.Text.StringBuilder("")
-    Private _Q As Boolean
+    Private _UseQuotes As Boolean
     Private _CurrentDb As String = "postgres"
     Private _CurrentSchema As String = "public"
     Private _Schemas As ArrayList
@@ -17,7 +17,7 @@ Public Class FirebirdToFirebird
     Private _Serials As ArrayList
     Private P_Definition As Boolean = True
     Private P_Data As Boolean = True
-    Private h_TAbles As Generic.SortedList(Of String, DBTable)
+    Private h_Tables As Generic.SortedList(Of String, DBTable)
     Private Quoter As DbQuoter = New DbQuoter(dbEnum.eFirebird)
     Private objectNames As New Hashtable()
     ''' <summary>
@@ -25,23 +25,23 @@ Public Class FirebirdToFirebird
     ''' </summary>
     Public Property SetTables(ByVal Name As String) As Boolean
         Get
-            Return h_TAbles(Name).IsSelected
+            Return h_Tables(Name).IsSelected
         End Get
         Set(ByVal value As Boolean)
-            h_TAbles(Name).IsSelected = value
+            h_Tables(Name).IsSelected = value
         End Set
     End Property
     Public Property UseQuotes() As Boolean
         Get
-            Return _Q
+            Return _UseQuotes
         End Get
         Set(ByVal value As Boolean)
-            _Q = value
+            _UseQuotes = value
         End Set
     End Property
     Public ReadOnly Property Tables() As Generic.SortedList(Of String, DBTable)
         Get
-            Return h_TAbles
+            Return h_Tables
         End Get
     End Property
     Public Property Definition() As Boolean
@@ -102,20 +102,20 @@ Public Class FirebirdToFirebird
         da.Fill(dt)
         ' Replaces the whole list. Selections and tables added by AddQueries are lost whenever
         ' this runs again, for example through the Schema setter.
-        h_TAbles = New Generic.SortedList(Of String, DBTable)
+        h_Tables = New Generic.SortedList(Of String, DBTable)
         For Each dr As DataRow In dt.Rows
-            Dim rename As String = DirectCast(dr(0), String).Trim
+            Dim tableName As String = DirectCast(dr(0), String).Trim
             tba = New DBTable
-            tba.Name = rename
+            tba.Name = tableName
             tba.DBTarget = "Firebird"
             tba.IsSelected = True
-            h_TAbles.Add(rename, tba)
+            h_Tables.Add(tableName, tba)
         Next
         LoadColumns()
     End Sub
     Private Sub LoadColumns()
         Dim col As ColumnTable
-        For Each T As KeyValuePair(Of String, DBTable) In h_TAbles
+        For Each T As KeyValuePair(Of String, DBTable) In h_Tables
             ' The restrictions are catalog, schema, table and column. Only the table name is
             ' fixed.
             Dim dt As DataTable = cn.GetSchema("Columns", New String() {Nothing, Nothing, T.Key, Nothing})
@@ -222,7 +222,7 @@ Public Class FirebirdToFirebird
         Dim TableList As New System.Text.StringBuilder("")
         Dim Cont As Integer
         If Definition Then
-            For Each T As KeyValuePair(Of String, DBTable) In h_TAbles
+            For Each T As KeyValuePair(Of String, DBTable) In h_Tables
                 If T.Value.IsSelected Then
                     Cont += 1
                     ' Every 8th entry gets a line break before its comma, which keeps the IN
@@ -352,7 +352,7 @@ Public Class FirebirdToFirebird
             End If
         End If
         If Definition Then
-            For Each T As KeyValuePair(Of String, DBTable) In h_TAbles
+            For Each T As KeyValuePair(Of String, DBTable) In h_Tables
                 If (T.Value.IsSelected) Then
                     ' This drop checks RDB$RELATIONS first, so a table missing from the target
                     ' database does not stop the script.
@@ -367,7 +367,7 @@ Public Class FirebirdToFirebird
         End If
         _DropTxt.Append("COMMIT;")
         _DropTxt.Append(vbCrLf)
-        For Each T As KeyValuePair(Of String, DBTable) In h_TAbles
+        For Each T As KeyValuePair(Of String, DBTable) In h_Tables
             If T.Value.IsSelected Then
                 CreateTables(T.Key)
                 _Txt.Append(vbCrLf)
@@ -394,21 +394,21 @@ Public Class FirebirdToFirebird
             _DropTxt.Append(vbCrLf)
             ' One generator and one BEFORE INSERT trigger per autoincrement column. Names come
             ' from "Gen_" or "Tr_" plus table and column, made unique and cut to length by
-            ' GetUnivoqueObjectName.
+            ' GetUniqueObjectName.
             For SerialCont As Integer = 0 To _Serials.Count - 1
                 Dim proposalStr As New StringBuilder()
                 proposalStr.Append("Gen_")
                 proposalStr.Append([Table])
                 proposalStr.Append("_")
                 proposalStr.Append(_Serials(SerialCont))
-                Dim GenName As String = GetUnivoqueObjectName(proposalStr.ToString)
+                Dim GenName As String = GetUniqueObjectName(proposalStr.ToString)
 
                 proposalStr = New StringBuilder()
                 proposalStr.Append("Tr_")
                 proposalStr.Append([Table])
                 proposalStr.Append("_")
                 proposalStr.Append(_Serials(SerialCont))
-                Dim TrgName As String = GetUnivoqueObjectName(proposalStr.ToString)
+                Dim TrgName As String = GetUniqueObjectName(proposalStr.ToString)
 
                 ' The generator drop goes into _DropTxt, not _Txt. Export places all of
                 ' _DropTxt before _Txt, so every old generator is gone before any CREATE
@@ -537,7 +537,7 @@ Public Class FirebirdToFirebird
     ''' is appended, and the base is shortened further once the number reaches 3 digits.
     ''' Example: a second "Gen_T_ID" becomes "Gen_T_ID2".
     ''' </summary>
-    Private Function GetUnivoqueObjectName(ByVal proposal As String) As String
+    Private Function GetUniqueObjectName(ByVal proposal As String) As String
         Dim ProposalResult As String = Left(proposal, 27)
         ' objectNames is a case-sensitive Hashtable and is never cleared. Names handed out by
         ' an earlier Export stay reserved, so a repeated Export on the same instance gets
@@ -566,7 +566,7 @@ Public Class FirebirdToFirebird
     End Function
     Private Sub CreateColumns(ByVal idTable As String)
         Dim Firstpassed As Boolean = False
-        Dim T As DBTable = h_TAbles(idTable)
+        Dim T As DBTable = h_Tables(idTable)
         For I As Integer = 0 To T.Columns.Count - 1
             With T.Columns(I)
                 If .IsSelected Then
@@ -648,7 +648,7 @@ Public Class FirebirdToFirebird
             ConstraintName = CStr(dt.Rows(subIndex)("PK_NAME"))
             _Txt.Append("CONSTRAINT ")
             _Txt.Append(Chr(34))
-            _Txt.Append(GetUnivoqueObjectName(ConstraintName))
+            _Txt.Append(GetUniqueObjectName(ConstraintName))
             _Txt.Append(Chr(34))
             _Txt.Append(" PRIMARY KEY(")
             firstCreateConstraint = False
@@ -680,7 +680,7 @@ Public Class FirebirdToFirebird
             ConstraintName = CStr(dt.Rows(subIndex)("UK_NAME"))
             _Txt.Append("CONSTRAINT ")
             _Txt.Append(Chr(34))
-            _Txt.Append(GetUnivoqueObjectName(ConstraintName))
+            _Txt.Append(GetUniqueObjectName(ConstraintName))
             _Txt.Append(Chr(34))
             _Txt.Append(" UNIQUE(")
             firstCreateConstraint = False
@@ -715,7 +715,7 @@ Public Class FirebirdToFirebird
             _ForeignsTxt.Append(Quoter.QuoteNameFB([idTable], UseQuotes))
             _ForeignsTxt.Append(" ADD CONSTRAINT ")
             _ForeignsTxt.Append(Chr(34))
-            _ForeignsTxt.Append(GetUnivoqueObjectName(ConstraintName))
+            _ForeignsTxt.Append(GetUniqueObjectName(ConstraintName))
             _ForeignsTxt.Append(Chr(34))
             _ForeignsTxt.Append(" FOREIGN KEY(")
 
@@ -759,7 +759,7 @@ Public Class FirebirdToFirebird
         'Insert Rows
         Dim Firstpassed As Boolean
         Dim sel As New StringBuilder("")
-        Dim T As DBTable = h_TAbles(idTable)
+        Dim T As DBTable = h_Tables(idTable)
         If T.IsQuery Then
             sel.Append(T.QueryString)
         Else
@@ -967,6 +967,6 @@ Public Class FirebirdToFirebird
             tab.Columns(i).NewName = Quoter.QuoteNameFB(tab.Columns(i).Name, UseQuotes)
         Next
         da.Dispose()
-        h_TAbles.Add(qryName, tab)
+        h_Tables.Add(qryName, tab)
     End Sub
 End Class
