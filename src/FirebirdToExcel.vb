@@ -257,8 +257,6 @@ Public Class FirebirdToExcel
 
         For Each kvp As Generic.KeyValuePair(Of String, DBTable) In h_Tables
             Dim Dt As DataTable = cn.GetSchema("Columns", New String() {Nothing, Nothing, kvp.Key, Nothing})
-            Dim t As Boolean = False
-            Dim diff As Boolean = False
 
             _Serials = New ArrayList
             For Each r As DataRow In Dt.Rows
@@ -340,7 +338,6 @@ Public Class FirebirdToExcel
     Private Sub CreateColumns(ByVal idTable As String)
         Dim q As String
         Dim Dt As DataTable = cn.GetSchema("Columns", New String() {Nothing, Nothing, idTable, Nothing})
-            Dim t As Boolean = False
             Dim diff As Boolean = False
 
             _Serials = New ArrayList
@@ -370,7 +367,6 @@ Public Class FirebirdToExcel
             If Not TypeOf (r("COLUMN_DEFAULT")) Is DBNull Then
                 _Txt.Append(r("COLUMN_DEFAULT"))
             End If
-            t = False
         Next
 
     End Sub
@@ -451,7 +447,6 @@ Public Class FirebirdToExcel
         Dim Dt As DataTable = cn.GetSchema("PrimaryKeys", New String() {Nothing, Nothing, idTable})
         Dim x As Integer = 0
         'PrimaryKeys
-        Dt = cn.GetSchema("PrimaryKeys", New String() {Nothing, Nothing, idTable})
 
         While x < Dt.Rows.Count
             ' Each constraint starts with a comma because it follows the column list inside the
@@ -588,15 +583,15 @@ Public Class FirebirdToExcel
 
     End Sub
 
-    Private Sub PrepareDataString(ByVal Dr As Object, ByVal dt As String)
+    Private Sub PrepareDataString(ByVal value As Object, ByVal dataType As String)
         Dim i As Integer
         ' A type string that matches none of these lists falls to Case Else and is written as its
         ' ToString.
-        Select Case dt
+        Select Case dataType
             Case "null"
                 _Txt.Append(" NULL")
             Case "bool", "_bool", "bit"
-                Select Case Dr.ToString
+                Select Case value.ToString
                     ' Only these exact spellings give 1. Every other value is written as 0.
                     Case "t", "true", "y", "yes", "1"
                         _Txt.Append(1)
@@ -606,14 +601,14 @@ Public Class FirebirdToExcel
             Case "BLOB", "BLOB sub_type 2"
 
                 _Txt.Append("FROM_BASE64('")
-                _Txt.Append(Convert.ToBase64String(Dr.Value))
+                _Txt.Append(Convert.ToBase64String(value.Value))
                 _Txt.Append("')")
 
             Case "varchar", "char", "blob sub_type 1"
                 _Txt.Append("'")
                 ' Surrounding spaces are trimmed and single quotes doubled, so O'Brien becomes
                 ' 'O''Brien'.
-                Dim st As String = Trim(Dr)
+                Dim st As String = Trim(value)
                 For i = 0 To st.Length - 1
                     _Txt.Append(st(i))
                     If st(i) = "'" Then
@@ -623,13 +618,13 @@ Public Class FirebirdToExcel
                 _Txt.Append("'")
             Case "INTEGER", "bigint", "smallint"
 
-                _Txt.Append(Dr.ToString.Replace("(", "").Replace(")", ""))
+                _Txt.Append(value.ToString.Replace("(", "").Replace(")", ""))
             Case "float", "DOUBLE PRECISION", "Decimal", "NUMERIC"
                 ' Commas become dots and parentheses are dropped, so "1,5" is written as 1.5.
-                _Txt.Append(Dr.ToString.Replace(",", ".").Replace("(", "").Replace(")", ""))
+                _Txt.Append(value.ToString.Replace(",", ".").Replace("(", "").Replace(")", ""))
             Case "text", "_text", "_bpchar", "_varchar", "bpchar", "varchar"
                 _Txt.Append("'")
-                Dim st As String = Trim(Dr)
+                Dim st As String = Trim(value)
                 For i = 0 To st.Length - 1
                     _Txt.Append(st(i))
                     If st(i) = "'" Then
@@ -642,22 +637,22 @@ Public Class FirebirdToExcel
                 _Txt.Append(" STR_TO_DATE('")
                 ' The date pattern is paired with the matching STR_TO_DATE mask, day-month-year
                 ' then time. Changing either side alone breaks the parse.
-                _Txt.Append(CDate(Dr).ToString("dd-MM-yyy HH:mm:ss"))
+                _Txt.Append(CDate(value).ToString("dd-MM-yyy HH:mm:ss"))
                 _Txt.Append("','%d-%m-%Y %H:%i:%s')")
 
             Case "date", "_date"
                 _Txt.Append(" STR_TO_DATE('")
-                _Txt.Append(CDate(Dr).ToString("dd-MM-yyy"))
+                _Txt.Append(CDate(value).ToString("dd-MM-yyy"))
                 _Txt.Append("','%d-%m-%Y')")
             Case "reltime", "_reltime", "time", "_time", "interval", "timetz"
                 _Txt.Append(" STR_TO_DATE('")
-                _Txt.Append(CDate(Dr).ToString("HH:mm:ss"))
+                _Txt.Append(CDate(value).ToString("HH:mm:ss"))
                 _Txt.Append("','%H:%i:%s')")
 
             Case "varbit", "uuid", "_uuid"
-                _Txt.Append(Dr)
+                _Txt.Append(value)
             Case Else
-                _Txt.Append(Dr)
+                _Txt.Append(value)
         End Select
     End Sub
 

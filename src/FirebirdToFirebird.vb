@@ -119,8 +119,6 @@ Public Class FirebirdToFirebird
             ' The restrictions are catalog, schema, table and column. Only the table name is
             ' fixed.
             Dim dt As DataTable = cn.GetSchema("Columns", New String() {Nothing, Nothing, T.Key, Nothing})
-            Dim IsserialFound As Boolean = False
-            Dim DefaultFound As Boolean = False
             ' _Serials is reset for each table and filled again by CreateColumns. CreateTables
             ' relies on it holding only the current table's autoincrement columns.
             _Serials = New ArrayList
@@ -236,7 +234,7 @@ Public Class FirebirdToFirebird
                         Firstpassed = True
                     End If
                     TableList.Append("'")
-                    TableList.Append(T.Key.ToString.ToUpper.Replace("'", "''"))
+                    TableList.Append(T.Key.ToUpper.Replace("'", "''"))
                     TableList.Append("'")
                 End If
             Next
@@ -636,7 +634,6 @@ Public Class FirebirdToFirebird
         Dim firstCreateConstraint As Boolean
         Dim ConstraintName As String
         Dim subIndex As Integer = 0
-        dt = cn.GetSchema("PrimaryKeys", New String() {Nothing, Nothing, idTable})
         ' Key rows for one constraint are expected to be adjacent. The inner Do loop takes
         ' consecutive rows with the same PK_NAME into a single clause. Example:
         ' (PK_A,ID1),(PK_A,ID2) give CONSTRAINT "PK_A" PRIMARY KEY(ID1,ID2).
@@ -837,31 +834,30 @@ Public Class FirebirdToFirebird
         System.Threading.Thread.CurrentThread.CurrentCulture = oldCultureInfo
 
     End Sub
-    Private Function PrepareCustomString(ByVal Dr As String, ByVal Type As String, ByVal NeedQuote As Boolean) As String
+    Private Function PrepareCustomString(ByVal value As String, ByVal Type As String, ByVal NeedQuote As Boolean) As String
         Dim sql As New System.Text.StringBuilder
         Dim I As Integer
         Select Case Type
             Case "timestamp"
                 sql.Append("'")
-                sql.Append(CDate(Dr.ToString).ToString("MM-dd-yyy HH:mm:ss"))
+                sql.Append(CDate(value).ToString("MM-dd-yyy HH:mm:ss"))
                 sql.Append("'")
             Case "date", "_date"
                 sql.Append("'")
-                sql.Append(CDate(Dr.ToString).ToString("yy-MM-dd"))
+                sql.Append(CDate(value).ToString("yy-MM-dd"))
                 sql.Append("'")
             Case "reltime", "_reltime", "time", "_time", "interval", "timetz"
                 sql.Append("'")
-                sql.Append(CDate(Dr.ToString).ToString("HH:mm:ss"))
+                sql.Append(CDate(value).ToString("HH:mm:ss"))
                 sql.Append("'")
             Case Else
                 If NeedQuote Then
                     sql.Append("'")
-                    Dim word As String = Dr
                     ' Each single quote is doubled for SQL. Example: O'Brien becomes
                     ' 'O''Brien'.
-                    For I = 0 To word.Length - 1
-                        sql.Append(word(I))
-                        If word(I) = "'" Then
+                    For I = 0 To value.Length - 1
+                        sql.Append(value(I))
+                        If value(I) = "'" Then
                             sql.Append("'")
                         End If
                     Next
@@ -869,18 +865,18 @@ Public Class FirebirdToFirebird
                 Else
                     ' The comma is replaced with a dot for decimals formatted in a
                     ' comma-decimal culture. Example: 3,5 gives 3.5.
-                    sql.Append(Dr.ToString.Replace(",", "."))
+                    sql.Append(value.Replace(",", "."))
                 End If
         End Select
         Return sql.ToString
     End Function
-    Private Function PrepareDataString(ByVal Dr As Object, ByVal dt As String) As String
+    Private Function PrepareDataString(ByVal value As Object, ByVal dataType As String) As String
         Dim sql As New System.Text.StringBuilder("")
-        Select Case dt
+        Select Case dataType
             Case "null"
                 sql.Append(" NULL")
             Case "bool", "_bool", "bit"
-                Select Case Dr.ToString
+                Select Case value.ToString
                     ' Only these lowercase spellings map to 1. Any other text gives 0.
                     Case "t", "true", "y", "yes", "1"
                         sql.Append(1)
@@ -889,7 +885,7 @@ Public Class FirebirdToFirebird
                 End Select
             Case "BLOB", "BLOB sub_type 2"
                 Dim buf1 As Byte()
-                buf1 = CType(Dr, Byte())
+                buf1 = CType(value, Byte())
                 ' This branch writes the hex literal straight into _Txt and returns an empty
                 ' string. The output lands in the right place only because DataPump appends
                 ' the result to _Txt right after this call. Example: bytes 0A FF give x'0AFF',
@@ -906,7 +902,7 @@ Public Class FirebirdToFirebird
                 sql.Append("'")
                 ' Trim removes the padding that CHAR values carry, along with any leading or
                 ' trailing spaces in the data.
-                Dim word As String = Trim(CStr(Dr))
+                Dim word As String = Trim(CStr(value))
 
                 For I As Integer = 0 To word.Length - 1
                     sql.Append(word(I))
@@ -916,12 +912,12 @@ Public Class FirebirdToFirebird
                 Next
                 sql.Append("'")
             Case "INTEGER", "bigint", "smallint"
-                sql.Append(Dr.ToString.Replace("(", "").Replace(")", ""))
+                sql.Append(value.ToString.Replace("(", "").Replace(")", ""))
             Case "float", "DOUBLE PRECISION", "Decimal", "NUMERIC"
-                sql.Append(Dr.ToString.Replace(",", ".").Replace("(", "").Replace(")", ""))
+                sql.Append(value.ToString.Replace(",", ".").Replace("(", "").Replace(")", ""))
             Case "text", "_text", "_bpchar", "_varchar", "bpchar", "varchar"
                 sql.Append("'")
-                Dim word As String = Trim(CStr(Dr))
+                Dim word As String = Trim(CStr(value))
                 For I As Integer = 0 To word.Length - 1
                     sql.Append(word(I))
                     If word(I) = "'" Then
@@ -931,20 +927,20 @@ Public Class FirebirdToFirebird
                 sql.Append("'")
             Case "timestamp"
                 sql.Append("'")
-                sql.Append(CDate(Dr).ToString("MM-dd-yyy HH:mm:ss.fff"))
+                sql.Append(CDate(value).ToString("MM-dd-yyy HH:mm:ss.fff"))
                 sql.Append("'")
             Case "date", "_date"
                 sql.Append("'")
-                sql.Append(CDate(Dr.ToString).ToString("yy-MM-dd"))
+                sql.Append(CDate(value.ToString).ToString("yy-MM-dd"))
                 sql.Append("'")
             Case "reltime", "_reltime", "time", "_time", "interval", "timetz"
                 sql.Append("'")
-                sql.Append(CDate(Dr.ToString).ToString("HH:mm:ss"))
+                sql.Append(CDate(value.ToString).ToString("HH:mm:ss"))
                 sql.Append("'")
             Case "varbit", "uuid", "_uuid"
-                sql.Append(Dr)
+                sql.Append(value)
             Case Else
-                sql.Append(Dr)
+                sql.Append(value)
         End Select
         Return sql.ToString
     End Function
