@@ -11,10 +11,10 @@ Public Class Display
     Private d As Date = Now
     Private de, d05 As Date 'de-data i ora scanari de 1024, d05-scanari de 512
 
-    Private Width, Higth As Integer
+    Private Width, Height As Integer
 
     Public Sub New(ByVal x As Integer, ByVal y As Integer)
-        Width = x : Higth = y
+        Width = x : Height = y
         Resize(x, y)
     End Sub
 
@@ -25,7 +25,7 @@ Public Class Display
     End Property
 
     Public Sub Resize(ByVal x As Integer, ByVal y As Integer)
-        Width = x : Higth = y
+        Width = x : Height = y
         ' Each redraw builds a new bitmap, so GetImage must be read again after every Draw.
         part = New Bitmap(x, y, Imaging.PixelFormat.Format32bppArgb)
         g = Graphics.FromImage(part)
@@ -35,8 +35,6 @@ Public Class Display
 
         Dim jk As Integer
         Dim txtFont As System.Drawing.Font
-        Dim Ptext As New Pen(Color.Red, 2)
-        Dim s1, s2 As String
 
         ' Plot margins are 4% left and right, 3% top and 4% bottom. Example: 800 x 600 gives 32 to
         ' 768 by 18 to 576.
@@ -80,11 +78,10 @@ Public Class Display
         Next
 
         Dim Pen1 As Pen
-        Dim j, a, b, j1, v1, v2, v0 As Integer
+        Dim j, a, b, j1, v1, v0 As Integer
         Dim s As String
         Dim t1, t0 As TimeSpan
         Dim ct As Double
-        Dim equ1 As Boolean = False, equ2 As Boolean = False
         Dim kTx As Double = (xor2 - xor1) / (mArr.BufferSize - 1)
         ' Max must differ from Min, since their difference is the divisor. Y is yor2 minus the
         ' value's height above Min times pixels per unit.
@@ -182,7 +179,7 @@ Public Class Display
         g.DrawString(d1, txtFont, Brushes.Cyan, CInt(0.5 * x) - 4 * txtFont.Size, 0)
 
 
-        txtFont.Dispose() : LineC.Dispose() : Ptext.Dispose()
+        txtFont.Dispose() : LineC.Dispose()
         g.Dispose()
     End Sub
 
@@ -251,7 +248,7 @@ Public Class Display
     End Sub
 
     Public Sub Draw()
-        Resize(Width, Higth)
+        Resize(Width, Height)
     End Sub
 
     Public Sub AddVariable(ByVal ix As Integer, Optional ByVal name As String = "")
@@ -332,7 +329,7 @@ Public Class Display
         Public Function AddCollection(ByVal ix As Integer, Optional ByVal Name As String = "") As MyArray
             Return AddCollection(ix, ColorServer, Name)
         End Function
-        Public Function AddCollection(ByVal ix As Integer, ByVal clr As System.Drawing.Color, Optional ByVal Name As String = "")
+        Public Function AddCollection(ByVal ix As Integer, ByVal clr As System.Drawing.Color, Optional ByVal Name As String = "") As MyArray
             Dim k As Integer = UBound(pBuffer)
             ' The slot array starts with 11 entries and grows by 5 when the next index passes the
             ' end.
@@ -501,7 +498,7 @@ Public Class Display
 
 
         Public Class MyArray
-            Private pBuffer As Object = 1024
+            Private pBuffer As Integer = 1024
             Private PArray(pBuffer - 1) As p
             Private i As Integer
             Private O As Byte = 0
