@@ -33,20 +33,19 @@ Public Class SProtocol
     ''' 8-byte frames and waits up to 200 ms after the last byte for the rest; a frame still partial
     ''' then is completed by the next call. A failure drops the frame begun and shows its message.
     ''' </summary>
-    Private Sub SProtocol_DataReceived(value As Object, e As System.IO.Ports.SerialDataReceivedEventArgs) Handles MyClass.DataReceived
-        On Error GoTo L0
+    Private Sub SProtocol_DataReceived(sender As Object, e As System.IO.Ports.SerialDataReceivedEventArgs) Handles MyClass.DataReceived
+        On Error GoTo onError
         Dim i As Integer
         Dim Tout As TimeSpan
-        Dim tIME As Date
+        Dim lastByteTime As Date
         BytesCount = 8 - MainBuffer.Count
-        Tout = New TimeSpan(100)
-        tIME = Now()
-        Tout = tIME.Subtract(Now())
+        lastByteTime = Now()
+        Tout = lastByteTime.Subtract(Now())
         While BytesCount > 0 And Tout.TotalMilliseconds < 200
 
-            While value.BytesToRead > 0
-                tIME = Now()
-                MainBuffer.Add(value.ReadByte())
+            While sender.BytesToRead > 0
+                lastByteTime = Now()
+                MainBuffer.Add(sender.ReadByte())
                 BytesCount = BytesCount - 1
                 If BytesCount = 0 Then
                     Dim tBuf As Byte() = New Byte(3) {}
@@ -68,16 +67,16 @@ Public Class SProtocol
                     BytesCount = 8
                 End If
             End While
-            Tout = Now().Subtract(tIME)
+            Tout = Now().Subtract(lastByteTime)
         End While
 Exit_DataReceived:
         Exit Sub
-L0:
+onError:
         MainBuffer = New ArrayList()
         MsgBox(Err.Description)
     End Sub
 
-    Private Sub r_Close() Handles MyClass.CanClose
+    Private Sub SProtocol_CanClose() Handles MyClass.CanClose
         Close()
     End Sub
 
@@ -87,12 +86,11 @@ L0:
     Public Sub SendMessage(var As Byte, SetOrAsk As sOa, value As Long)
         Dim buff As Byte() = New Byte(7) {}
         Dim tBuf As Byte() = New Byte(3) {}
-        Dim ii As Integer
         Dim ex As Exception
 
         buff(0) = &HF0
         buff(1) = SetOrAsk
-        buff(2) = CByte(var)
+        buff(2) = var
         iToB(value, tBuf)
         buff(3) = tBuf(0)
         buff(4) = tBuf(1)
