@@ -70,7 +70,7 @@ Public Class frmMain
                    variables.PRESSURE_SETPOINT, _
                      variables.DELAY, variables.DELAY, variables.LOAD, variables.SAVE, _
                   variables.RESET_EEPROM}
-    Dim d As Long
+    Dim updates As Long
     Dim r As Boolean = False
     Dim MainBuffer As New ArrayList
     Dim BytesCount As Integer
@@ -130,10 +130,10 @@ Public Class frmMain
     Private Sub frmMain_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         On Error GoTo onError
         dImg = New Display(PictureBox1.Width, PictureBox1.Height)
-        dImg.AddVariable(3, Color.Lime, "Light Read")
-        dImg.AddVariable(2, "Light Off")
-        dImg.AddVariable(1, "Light ON")
-        dImg.AddVariable(4, "L1")
+        dImg.AddVariable(variables.LIGHT_READ, Color.Lime, "Light Read")
+        dImg.AddVariable(variables.LIGHT_OFF, "Light Off")
+        dImg.AddVariable(variables.LIGHT_ON, "Light ON")
+        dImg.AddVariable(variables.L1, "L1")
         PictureBox1.Image = dImg.GetImage
         q = New Queue(Of variables)
         tscbCOMList.Text = "COM3"
@@ -196,11 +196,11 @@ onError:
 
                 Select Case q.Dequeue
 
-                    Case 2
+                    Case variables.LIGHT_OFF
                         appBuffer(0) = b(0)
                         appBuffer(1) = b(3)
                         s.Append(On_LIGHT_OFF_Read(appBuffer, t))
-                    Case 1
+                    Case variables.LIGHT_ON
                         appBuffer(0) = b(2)
                         appBuffer(1) = b(3)
                         s.Append(On_LIGHT_ON_Read(appBuffer, t))
@@ -232,7 +232,7 @@ onError:
                         appBuffer(1) = b(3)
                         s.Append(On_LIGHT_Read_Read(appBuffer, t))
                     Case variables.ALL
-                        d = d + 1
+                        updates = updates + 1
 
                         ' An FC3 reply is address, function, byte count, then two big-endian bytes
                         ' per register. This holds only because the poll starts at register 0.
@@ -240,22 +240,22 @@ onError:
                         num = 3 + (2 * map_Variables(variables.LIGHT_READ, 0))
                         appBuffer(0) = b(num)
                         appBuffer(1) = b(num + 1)
-                        SaveInDB(variables.LIGHT_READ, t, CLng(On_LIGHT_Read_Read(appBuffer, t)))
+                        SaveInDB(variables.LIGHT_READ, t, On_LIGHT_Read_Read(appBuffer, t))
 
                         num = 3 + (2 * map_Variables(variables.LIGHT_OFF, 0))
                         appBuffer(0) = b(num)
                         appBuffer(1) = b(num + 1)
-                        SaveInDB(variables.LIGHT_OFF, t, CLng(On_LIGHT_OFF_Read(appBuffer, t)))
+                        SaveInDB(variables.LIGHT_OFF, t, On_LIGHT_OFF_Read(appBuffer, t))
 
                         num = 3 + (2 * map_Variables(variables.LIGHT_ON, 0))
                         appBuffer(0) = b(num)
                         appBuffer(1) = b(num + 1)
-                        SaveInDB(variables.LIGHT_ON, t, CLng(On_LIGHT_ON_Read(appBuffer, t)))
+                        SaveInDB(variables.LIGHT_ON, t, On_LIGHT_ON_Read(appBuffer, t))
 
                         num = 3 + (2 * map_Variables(variables.L1, 0))
                         appBuffer(0) = b(num)
                         appBuffer(1) = b(num + 1)
-                        SaveInDB(variables.L1, t, CLng(On_L1_Read(appBuffer, t)))
+                        SaveInDB(variables.L1, t, On_L1_Read(appBuffer, t))
 
                         num = 3 + (2 * map_Variables(variables.L1_MANUALLY, 0))
                         appBuffer(0) = b(num)
@@ -266,16 +266,16 @@ onError:
                         num = 3 + (2 * map_Variables(variables.PRESSURE_OFF, 0))
                         appBuffer(0) = b(num)
                         appBuffer(1) = b(num + 1)
-                        SaveInDB(variables.PRESSURE_OFF, t, CLng(On_PRESSURE_OFF_Read(appBuffer, t)))
+                        SaveInDB(variables.PRESSURE_OFF, t, On_PRESSURE_OFF_Read(appBuffer, t))
 
                         num = 3 + (2 * map_Variables(variables.PRESSURE_ON, 0))
                         appBuffer(0) = b(num)
                         appBuffer(1) = b(num + 1)
-                        SaveInDB(variables.PRESSURE_ON, t, CLng(On_PRESSURE_ON_Read(appBuffer, t)))
+                        SaveInDB(variables.PRESSURE_ON, t, On_PRESSURE_ON_Read(appBuffer, t))
                         num = 3 + (2 * map_Variables(variables.PRESSURE_SETPOINT, 0))
                         appBuffer(0) = b(num)
                         appBuffer(1) = b(num + 1)
-                        SaveInDB(variables.PRESSURE_SETPOINT, t, CLng(On_PRESSURE_SETPOINT_Read(appBuffer, t)))
+                        SaveInDB(variables.PRESSURE_SETPOINT, t, On_PRESSURE_SETPOINT_Read(appBuffer, t))
 
                         ' Only the first ALL reply after each tmDatabase tick is logged, so the
                         ' database gets at most one set of rows per second whatever the poll
@@ -318,7 +318,7 @@ onError:
     ''' enqueued.
     ''' </summary>
     Private Sub Timer1_Tick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Timer1.Tick
-        com.SendFc3(1, 0, 13)
+        com.SendFc3(1, variables.SYSTEM, variables.VARIABLES_COUNT)
         q.Enqueue(variables.ALL)
 
 
@@ -326,13 +326,13 @@ onError:
 
     Private Sub nuOff_ValueChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles nuOff.ValueChanged
         If fromBoard Then Exit Sub
-        com.SendFc16(1, map_Variables(variables.LIGHT_OFF, 0), map_Variables(variables.LIGHT_OFF, 1), New UInt16() {Convert.ToUInt32(nuOff.Value)})
+        com.SendFc16(1, map_Variables(variables.LIGHT_OFF, 0), map_Variables(variables.LIGHT_OFF, 1), New UInt16() {CUShort(nuOff.Value)})
 
     End Sub
 
     Private Sub nuOn_ValueChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles nuOn.ValueChanged
         If fromBoard Then Exit Sub
-        com.SendFc16(1, map_Variables(variables.LIGHT_ON, 0), map_Variables(variables.LIGHT_ON, 1), New UInt16() {Convert.ToUInt32(nuOn.Value)})
+        com.SendFc16(1, map_Variables(variables.LIGHT_ON, 0), map_Variables(variables.LIGHT_ON, 1), New UInt16() {CUShort(nuOn.Value)})
     End Sub
 
     Private Sub com_MessageReceived(ByVal b() As Byte) Handles com.MessageReceived
@@ -400,7 +400,7 @@ onError:
         fromBoard = True
         nuOn.Value = val
         fromBoard = False
-        dImg.NewPoint(1, t, val)
+        dImg.NewPoint(variables.LIGHT_ON, t, val)
         Return val
     End Function
 
@@ -412,7 +412,7 @@ onError:
         fromBoard = True
         nuOff.Value = val
         fromBoard = False
-        dImg.NewPoint(2, t, val)
+        dImg.NewPoint(variables.LIGHT_OFF, t, val)
         Return val
     End Function
 
@@ -421,13 +421,13 @@ onError:
         ' Values above Maximum (1023) make this throw.
         ProgressBar1.Value = val
         lblAn.Text = val
-        dImg.NewPoint(3, t, val)
+        dImg.NewPoint(variables.LIGHT_READ, t, val)
         Return val
 
     End Function
 
     Private Function On_L1_Read(ByVal b() As Byte, ByVal t As DateTime) As Long
-        Dim val As Long = CUInt((b(0) << 0) Or b(1))
+        Dim val As Long = b(0) Or b(1)
         bL1 = val And 1
         If val = 1 Then
             tbONOFF.Text = "On"
@@ -440,13 +440,13 @@ onError:
             tbONOFF.BackColor = SystemColors.Control
         End If
         ' Scaled by 500 so the 0/1 state is visible beside the 0 to 1023 readings.
-        dImg.NewPoint(4, Now, 500 * val)
+        dImg.NewPoint(variables.L1, Now, 500 * val)
         Return val
 
     End Function
 
     Private Function On_L1_MANUALLY_Read(ByVal b() As Byte, ByVal t As DateTime) As Long
-        Dim val As Long = CUInt(b(0) Or b(1))
+        Dim val As Long = b(0) Or b(1)
         bManual = val And 1
         If bManual = 1 Then
             btActivate.ForeColor = Color.LightYellow
@@ -498,11 +498,11 @@ onError:
     End Sub
 
     ''' <summary>
-    ''' Runs every 1000 ms, so d is the number of ALL replies per second.
+    ''' Runs every 1000 ms, so updates is the number of ALL replies per second.
     ''' </summary>
     Private Sub tmDatabase_Tick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles tmDatabase.Tick
         canInsert = 1
-        lblUpdates.Text = d
-        d = 0
+        lblUpdates.Text = updates
+        updates = 0
     End Sub
 End Class
