@@ -2,12 +2,11 @@ Public Class ExcelFiller
     Sub ExportTo(ByVal ds As DataSet, ByVal path As String)
         Dim trim() As Char = {""""c, "'"c, " "c}
         Dim ExcelApp As Microsoft.Office.Interop.Excel.Application = CreateObject("Excel.Application")
-        ' Dir returns an empty string when no file matches path, which selects the new-workbook
-        ' branch.
-        Dim Temp As String = Dir(path)
         Dim bNew As Boolean = False
         Dim WB As Microsoft.Office.Interop.Excel.Workbook
-        If Temp <> "" Then
+        ' Dir returns an empty string when no file matches path, which selects the new-workbook
+        ' branch.
+        If Dir(path) <> "" Then
             WB = ExcelApp.Workbooks.Open(path)
         Else
             'Wenn das büro unbekannt ist soll eine neue datei angelegt und

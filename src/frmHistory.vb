@@ -80,7 +80,7 @@ Public Class frmHistory
         SaveFileDialog1.Title = "Save File"
         If SaveFileDialog1.ShowDialog() <> DialogResult.OK Then Exit Sub
         If SaveFileDialog1.FileName <> "" Then
-            Dim fs As IO.FileStream = CType(SaveFileDialog1.OpenFile(), IO.FileStream)
+            Dim fs As IO.Stream = SaveFileDialog1.OpenFile()
             Dim file As String = SaveFileDialog1.FileName
 
             ' OpenFile creates the file; it is closed right away so WriteAllText below can reopen
@@ -132,7 +132,7 @@ Public Class frmHistory
                     Exit Do
                 End If
             Loop While True
-            Dim m As String = bu.Export
+            bu.Export()
 
         End If
     End Sub
