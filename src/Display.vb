@@ -7,7 +7,7 @@ Public Class Display
     Private xLC As Integer = 15
     Private yLC As Integer = 9
     Private Interval As Double = 100
-    Private mArr As New CollectionOfMyarray
+    Private mArr As New CollectionOfMyArray
     Private d As Date = Now
     Private de, d05 As Date 'de-data i ora scanari de 1024, d05-scanari de 512
 
@@ -259,7 +259,7 @@ Public Class Display
     End Sub
 
 
-    Private Class CollectionOfMyarray
+    Private Class CollectionOfMyArray
         Private pBuffer() As MyArray = New MyArray(10) {}
         Private bufSize As Integer
         Private _InternalIndex As Integer = 0
