@@ -230,7 +230,7 @@ onError:
                     Case variables.LIGHT_READ
                         appBuffer(0) = b(2)
                         appBuffer(1) = b(3)
-                        s.Append(On_LIGHT_Read_Read(appBuffer, t))
+                        s.Append(On_LIGHT_READ_Read(appBuffer, t))
                     Case variables.ALL
                         updates = updates + 1
 
@@ -240,7 +240,7 @@ onError:
                         num = 3 + (2 * map_Variables(variables.LIGHT_READ, 0))
                         appBuffer(0) = b(num)
                         appBuffer(1) = b(num + 1)
-                        SaveInDB(variables.LIGHT_READ, t, On_LIGHT_Read_Read(appBuffer, t))
+                        SaveInDB(variables.LIGHT_READ, t, On_LIGHT_READ_Read(appBuffer, t))
 
                         num = 3 + (2 * map_Variables(variables.LIGHT_OFF, 0))
                         appBuffer(0) = b(num)
@@ -416,7 +416,7 @@ onError:
         Return val
     End Function
 
-    Private Function On_LIGHT_Read_Read(ByVal b() As Byte, ByVal t As DateTime) As Long
+    Private Function On_LIGHT_READ_Read(ByVal b() As Byte, ByVal t As DateTime) As Long
         Dim val As Long = (CLng(b(0)) << 8) Or b(1)
         ' Values above Maximum (1023) make this throw.
         ProgressBar1.Value = val
